@@ -1,0 +1,24 @@
+using System;
+using System.Windows.Forms;
+using System.Net.Sockets;
+using System.Xml.Serialization;
+using System.Security.Cryptography;
+
+
+namespace FileSendUpdate
+{
+    static class Program
+    {
+        /// <summary>
+        /// 应用程序的主入口点。
+        /// </summary>
+        [STAThread]
+        static void Main()
+        {
+
+            Application.EnableVisualStyles();
+            Application.SetCompatibleTextRenderingDefault(false);
+            Application.Run(new MainForm());
+        }
+    }
+}

@@ -1,0 +1,23 @@
+Imports System.IO
+
+Namespace FileSend
+Module mdlRwIniFile
+    Private Declare Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+    Private Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
+    Friend Function ReadIni(ByVal strSectionName As String, ByVal strKeyName As String, ByVal fileName As String) As String
+        ' The value is written into this buffer of 255 NULs. Longer values are cut to 254
+        ' characters, and a missing key yields "" once the NULs are stripped.
+        Dim strIniDefault As String = New String(Chr(0), 255)
+        Dim strIniValue As String = ""
+        Dim intSize As Integer = GetPrivateProfileString(strSectionName, strKeyName, strIniValue, strIniDefault, 255, fileName)
+        Return strIniDefault.Replace(Chr(0), "")
+    End Function
+    Friend Function WriteIni(ByVal strSectionName As String, ByVal strKeyName As String, ByVal strValue As String, ByVal fileName As String) As Boolean
+        Dim intResult As Integer = WritePrivateProfileString(strSectionName, strKeyName, strValue, fileName)
+        ' Failure is reported only by this exception. The Boolean result is never assigned.
+        If intResult = 0 Then
+            Throw New IOException("配置文件写入失败。")
+        End If
+    End Function
+End Module
+End Namespace
