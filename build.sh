@@ -1,0 +1,31 @@
+#!/usr/bin/env bash
+# Builds every project of FileSend.slnx and runs every test under Mono.
+# The tests start windows and broadcast on UDP, so they run inside the fs-solo host of ../shared/netns
+# (root needed) on an X display (Xvfb is started when DISPLAY is unset).
+# Last line: "N passed, N failed".
+set -eo pipefail
+cd "$(dirname "$0")"
+dotnet build FileSend.slnx -c Release -nologo -v q
+if [ -z "$DISPLAY" ]; then
+  Xvfb :97 -screen 0 1280x1024x24 >/dev/null 2>&1 &
+  xvfb=$!; trap 'kill $xvfb' EXIT
+  export DISPLAY=:97; sleep 1
+fi
+export MONO_IOMAP=all
+runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
+rm -rf tests/results; mkdir -p tests/results
+status=0
+for t in tests/*.Tests; do
+  name=$(basename "$t")
+  dll=$(ls "$t"/bin/$name/Release/net48/$name.dll)
+  ../shared/netns run fs-solo mono "$runner" "$dll" -noshadow -parallel none -xml "tests/results/$name.xml" || status=1
+done
+python3 - tests/results/*.xml <<'PY'
+import sys, xml.etree.ElementTree as ET
+p = f = 0
+for x in sys.argv[1:]:
+    for a in ET.parse(x).getroot().iter('assembly'):
+        p += int(a.get('passed', 0)); f += int(a.get('failed', 0)) + int(a.get('errors', 0))
+print('%d passed, %d failed' % (p, f))
+PY
+exit $status
