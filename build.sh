@@ -15,9 +15,10 @@ export MONO_IOMAP=all
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
 rm -rf tests/results; mkdir -p tests/results
 status=0
-for t in tests/*.Tests; do
-  name=$(basename "$t")
-  dll=$(ls "$t"/bin/$name/Release/net48/$name.dll)
+# the test projects of FileSend.slnx (outputs follow $BuildTag, which MSBuild also takes from the environment)
+for proj in $(grep -o 'Path="tests/[^"]*proj"' FileSend.slnx | cut -d'"' -f2); do
+  t=$(dirname "$proj"); name=$(basename "${proj%.*}")
+  dll=$(ls "$t"/bin/$name$BuildTag/Release/net48/$name.dll)
   ../shared/netns run fs-solo mono "$runner" "$dll" -noshadow -parallel none -xml "tests/results/$name.xml" || status=1
 done
 python3 - tests/results/*.xml <<'PY'

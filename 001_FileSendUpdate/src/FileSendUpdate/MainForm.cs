@@ -151,6 +151,12 @@ namespace FileSendUpdate
             MainExe=2,//主程序
         }
 
+        //获取文件md5码(供UpdateFileNode使用)
+        public static string GetFileMD5(string fileName)
+        {
+            return SharedFunction.GetFileMD5(fileName);
+        }
+
         public bool IsUpdateOnline()
         {
             if (String.IsNullOrEmpty(MyUpdateInfo.UpdateFileListUrl))
@@ -411,9 +417,9 @@ namespace FileSendUpdate
         {
             string combined = folderName + "\\" + relativeName;
             string basePath = Path.GetFullPath(folderName + "\\");
-            if (!basePath.EndsWith("\\"))
+            if (!basePath.EndsWith(Path.DirectorySeparatorChar.ToString()))
             {
-                basePath += "\\";
+                basePath += Path.DirectorySeparatorChar;
             }
             string fullPath = Path.GetFullPath(combined);
             if (!fullPath.StartsWith(basePath, StringComparison.OrdinalIgnoreCase))
