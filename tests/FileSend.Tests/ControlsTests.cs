@@ -1,0 +1,70 @@
+using System;
+using System.Diagnostics;
+using System.Drawing;
+using System.Reflection;
+using System.Threading;
+using System.Windows.Forms;
+using FileSend;
+using FileSend.Forms;
+using FileSend.MyControls;
+using Xunit;
+
+namespace FileSend.Tests
+{
+    public class ControlsTests
+    {
+        private static void Pump(int ms)
+        {
+            Stopwatch sw = Stopwatch.StartNew();
+            while (sw.ElapsedMilliseconds < ms)
+            {
+                Application.DoEvents();
+                Thread.Sleep(10);
+            }
+        }
+
+        [Fact]
+        public void ColorSwatchRecoloursEveryOpenWindowAtOnce()
+        {
+            MainForm main = new MainForm();
+            main.MainSetting = new FileSendSetting();
+            MyForm chat = new MyForm();
+            MyForm history = new MyForm();
+            chat.Show();
+            history.Show();
+            ColorForm palette = new ColorForm(main);
+            palette.Show();
+
+            Label pink = (Label)palette.Controls.Find("Label4", true)[0];
+            typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance)
+                .Invoke(pink, new object[] { EventArgs.Empty });
+
+            Assert.Equal(Color.Pink, MyForm.AllBackColor);
+            Assert.Equal(Color.Pink, chat.BackColor);
+            Assert.Equal(Color.Pink, history.BackColor);
+            palette.Dispose();
+            chat.Dispose();
+            history.Dispose();
+        }
+
+        [Fact]
+        public void WindowAtTopEdgeHidesWhenMouseLeavesAndShowsAgain()
+        {
+            MyForm form = new MyForm();
+            form.StartPosition = FormStartPosition.Manual;
+            form.Bounds = new Rectangle(300, 0, 200, 150);
+            form.IsCanHiden = true;
+            form.Show();
+
+            Cursor.Position = new Point(400, 50);
+            Pump(800);
+            Cursor.Position = new Point(900, 700);
+            Pump(800);
+            Assert.Equal(-150 + 2 * MyForm.sideHeight, form.Top);
+
+            form.WhenMouseEnter();
+            Assert.Equal(0, form.Top);
+            form.Dispose();
+        }
+    }
+}
