@@ -1027,7 +1027,7 @@ namespace FileSend.Forms
                 case MediaStatus.VideoChating:
                     EndVideo();
                     faForm.UdpSendData(SharedFunction.XmlToByte("Video|DisConnect"), faUserNode.IP);
-                    InsertSystemMessage("对方中止了视频会话。", InfoIcon.Information);
+                    InsertSystemMessage("您中止了视频会话。", InfoIcon.Information);
                     break;
                 case MediaStatus.AudioSended:
                 case MediaStatus.AudioReved:
