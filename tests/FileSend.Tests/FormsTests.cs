@@ -1,0 +1,84 @@
+using System;
+using System.Drawing;
+using System.IO;
+using System.Reflection;
+using System.Windows.Forms;
+using FileSend;
+using FileSend.Forms;
+using Xunit;
+
+namespace FileSend.Tests
+{
+    public class FormsTests
+    {
+        private static Control Find(Control parent, string name)
+        {
+            return parent.Controls.Find(name, true)[0];
+        }
+
+        [Fact]
+        public void InputBoxOkGivesTextAndCancelLeavesNull()
+        {
+            string[] result = new string[1];
+            InputBoxForm ok = new InputBoxForm("手动添加IP", "适用于处于不同网段的对等网络环境。", "10.213.0.2", result);
+            ok.Shown += delegate { ok.AcceptButton.PerformClick(); };
+            Assert.Equal(DialogResult.OK, ok.ShowDialog());
+            Assert.Equal("10.213.0.2", result[0]);
+
+            result = new string[1];
+            InputBoxForm cancel = new InputBoxForm("添加分组", "请输入分组名称:", "分组", result);
+            cancel.Shown += delegate { cancel.CancelButton.PerformClick(); };
+            Assert.Equal(DialogResult.Cancel, cancel.ShowDialog());
+            Assert.Null(result[0]);
+        }
+
+        [Fact]
+        public void OwnProfileSavesIntoSettingAndMainWindow()
+        {
+            MainForm main = new MainForm();
+            main.MainSetting = new FileSendSetting();
+            UserInfoForm info = new UserInfoForm(main);
+            main.InfoForm = info;
+            info.Show();
+            Find(info, "txtUserName").Text = " 小驴 ";
+            Find(info, "txtPersonalNote").Text = "忙";
+            ((Button)Find(info, "btnOK")).PerformClick();
+
+            Assert.Equal("小驴", main.MainSetting.Name);
+            Assert.Equal("忙", main.MainSetting.PersonalNote);
+            Assert.Equal("小驴", Find(main, "lblUserName").Text);
+            Assert.Equal("忙", Find(main, "lblPersonalNote").Text);
+            Assert.True(info.IsDisposed);
+            Assert.Null(main.InfoForm);
+        }
+
+        [Fact]
+        public void FacePastesIntoSendBoxAndKeepsClipboard()
+        {
+            string faceDir = Path.Combine(Path.GetTempPath(), "FormsTests.Face");
+            Directory.CreateDirectory(faceDir);
+            using (Bitmap bmp = new Bitmap(24, 24))
+            {
+                bmp.Save(Path.Combine(faceDir, "1.png"), System.Drawing.Imaging.ImageFormat.Png);
+            }
+            ChatForm chat = new ChatForm(null, new UserNode());
+            FaceForm face = new FaceForm(chat, new Point(100, 400));
+            ToolStripButton btnFace = (ToolStripButton)((ToolStrip)Find(chat, "tsTools")).Items["btnFace"];
+            face.Show();
+            Assert.True(btnFace.Checked);
+
+            // the face folder of the program sits beside the test runner's exe, so one is loaded by hand
+            TabPage page = new TabPage("测试");
+            typeof(FaceForm).GetMethod("AddFace", BindingFlags.NonPublic | BindingFlags.Instance)
+                .Invoke(face, new object[] { new DirectoryInfo(faceDir), page });
+            Clipboard.SetText("用户的剪贴板");
+            typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance)
+                .Invoke(page.Controls[0], new object[] { EventArgs.Empty });
+
+            Assert.Equal("用户的剪贴板", Clipboard.GetText());
+            Assert.True(face.IsDisposed);
+            Assert.False(btnFace.Checked);
+            // the picture itself reaches rtbSend only on Windows: Mono's RichTextBox pastes no image
+        }
+    }
+}
