@@ -63,7 +63,7 @@ namespace FileSend.Forms
         {
             try
             {
-                string re = SharedFunction.GetUrlData("http://updates.example/Update/?Action=GetFileVersion&FileName=FileSend.exe").Trim();
+                string re = SharedFunction.GetUrlData(faForm.MainSetting.UpdateServerUrl + "?Action=GetFileVersion&FileName=FileSend.exe").Trim();
 
                 Version  OnlineVersion = new Version(re);
 
