@@ -39,6 +39,22 @@ namespace FileSend.Forms
 			faForm = fatherFrom;
 		}
 
+		private bool loadRaised;
+		/// <summary>
+		/// Load runs once, as on Windows. Mono raises it again when ShowInTaskbar recreates the handle
+		/// (StartUseProgressBar), where the strip-sized form makes SplitterDistance throw and ends the
+		/// message loop.
+		/// </summary>
+		protected override void OnLoad(EventArgs e)
+		{
+			if(loadRaised)
+			{
+				return;
+			}
+			loadRaised = true;
+			base.OnLoad(e);
+		}
+
 		#region Containers and Components
 		private System.ComponentModel.IContainer components = null;
 		private System.Windows.Forms.TreeView tvUsers;
@@ -229,6 +245,7 @@ namespace FileSend.Forms
 			this.scChatHistory.Location = new System.Drawing.Point(3, 16);
 			this.scChatHistory.Name = "scChatHistory";
 			this.scChatHistory.Orientation = System.Windows.Forms.Orientation.Horizontal;
+			this.scChatHistory.Panel2MinSize = 23;
 			// 
 			// scChatHistory.Panel1
 			// 
