@@ -14,12 +14,14 @@ fi
 export MONO_IOMAP=all
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
 rm -rf tests/results; mkdir -p tests/results
+# the programs keep their settings and history under HOME: the tests get a HOME of their own
+testhome=$(mktemp -d)
 status=0
 # the test projects of FileSend.slnx (outputs follow $BuildTag, which MSBuild also takes from the environment)
 for proj in $(grep -o 'Path="tests/[^"]*proj"' FileSend.slnx | cut -d'"' -f2); do
   t=$(dirname "$proj"); name=$(basename "${proj%.*}")
   dll=$(ls "$t"/bin/$name$BuildTag/Release/net48/$name.dll)
-  ../shared/netns run fs-solo mono "$runner" "$dll" -noshadow -parallel none -xml "tests/results/$name.xml" || status=1
+  HOME=$testhome ../shared/netns run fs-solo mono "$runner" "$dll" -noshadow -parallel none -xml "tests/results/$name.xml" || status=1
 done
 python3 - tests/results/*.xml <<'PY'
 import sys, xml.etree.ElementTree as ET

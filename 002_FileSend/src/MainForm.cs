@@ -118,11 +118,6 @@ namespace FileSend
 
             HeadIconBackImage = SharedFunction.GetBitmapResource("HeadIconBackNoColor");
 
-            Thread UpdateThread = new Thread(new ThreadStart(CheckUpdateThread));
-            UpdateThread.IsBackground = true;
-            UpdateThread.Name = "检查更新线程";
-            UpdateThread.Start();
-
             //读取原先自己外壳复制的文件并删除
             string[] CommandArgs = Environment.GetCommandLineArgs();
 
@@ -193,6 +188,10 @@ namespace FileSend
             lvUsers.Width = this.ClientSize.Width - 2;
 
             MainSetting = FileSendSetting.ReadSetting();
+            Thread UpdateThread = new Thread(new ThreadStart(CheckUpdateThread));
+            UpdateThread.IsBackground = true;
+            UpdateThread.Name = "检查更新线程";
+            UpdateThread.Start();
             Image UserImage = MainSetting.UserImage;
             if (UserImage == null)
             {
@@ -219,6 +218,7 @@ namespace FileSend
             MyForm.AllBackColor = MainSetting.GetBackColor();
             Point newFormPoint = new Point(MainSetting.Left, MainSetting.Top);
             Size newFormSize = new Size(MainSetting.Width, MainSetting.Height);
+            this.StartPosition = FormStartPosition.Manual;
             this.Location = newFormPoint;
             this.Size = newFormSize;
 
@@ -393,7 +393,7 @@ namespace FileSend
         {
             try
             {
-                string VersionUrl = "http://updates.example/Update/FileSend/Version.txt";
+                string VersionUrl = MainSetting.UpdateServerUrl + "FileSend/Version.txt";
                 string WebVersion = SharedFunction.GetUrlData(VersionUrl).Trim();
                 Version oWebVersion = new Version(WebVersion);
                 if (oWebVersion > new Version(Application.ProductVersion))
@@ -873,7 +873,7 @@ namespace FileSend
 
         private void 退出ToolStripMenuItem_Click(object sender, EventArgs e)
         {
-            Application.Exit();
+            this.Close();
         }
 
         private void 设置ToolStripMenuItem_Click(object sender, EventArgs e)
@@ -883,7 +883,14 @@ namespace FileSend
 
         private void 作者博客ToolStripMenuItem_Click(object sender, EventArgs e)
         {
-            Process.Start("http://blog.example/blog");
+            if (SharedFunction.IsRunOnWindows())
+            {
+                Process.Start("http://blog.example/blog");
+            }
+            else
+            {
+                Process.Start("xdg-open", "http://blog.example/blog");
+            }
         }
 
         private void 关于ToolStripMenuItem_Click(object sender, EventArgs e)
@@ -1435,19 +1442,16 @@ namespace FileSend
                 {
                     return;
                 }
-                this.Text = rtnIPInfo.TcpPort.ToString();
-                lblUserName.Text = Encoding.Default.GetString(retVal);
-                lblPersonalNote.Text = rtnIPInfo.UID;
                 switch (rtnIPInfo.Type)
                 {
                     case SelfIPInfo.UDPType.Online:
-                        MessageBox.Show(string.Format("UDP:IP {0} 发出上线消息。", point.ToString()));
                         SendToPeople(SelfIPInfo.UDPType.SureIP, point.Address);
                         lock (htOnlineUsersList)
                         {
                             if (htOnlineUsersList.ContainsKey(rtnIPInfo.UID))
                             {
                                 UserNode tmpUN = (UserNode)htOnlineUsersList[rtnIPInfo.UID];
+                                tmpUN.LastHeartBeatTime = DateTime.Now;
                                 if (tmpUN.TcpPort != rtnIPInfo.TcpPort)
                                 {
                                     tmpUN.TcpPort = rtnIPInfo.TcpPort;
@@ -1456,7 +1460,6 @@ namespace FileSend
                         }
                         break;
                     case SelfIPInfo.UDPType.SureIP:
-                        MessageBox.Show(string.Format("UDP: {0} 确认IP。", point.ToString()));
                         SelfIPInfo mySelf = new SelfIPInfo();
                         mySelf.UID = MainSetting.UID;
                         mySelf.Type = SelfIPInfo.UDPType.Respond;
@@ -1480,7 +1483,6 @@ namespace FileSend
                         }
                         break;
                     case SelfIPInfo.UDPType.Respond:
-                        MessageBox.Show(string.Format("UDP: {0} 回应。", point.ToString()));
                         rtnIPInfo.IP = point.Address.ToString();
                         AddItemToWaitSureList(rtnIPInfo);
                         break;
@@ -2006,7 +2008,7 @@ namespace FileSend
                     }
                     else
                     {
-                        newUN = (UserNode)htFriendList[UID];
+                        newUN = (UserNode)(htFriendList[UID] ?? htOnlineUsersList[UID]);
                         if (newUN != null)
                         {
                             newUN.UserName = remoteUserInfo.UserName;

@@ -11,20 +11,15 @@ namespace FileSend.Tests
 {
     /// <summary>
     /// Starts one MainForm (never closed: closing it ends the process) over a history file that is
-    /// not a database. The user's own history and setting files are kept aside meanwhile.
+    /// not a database. build.sh gives the tests a HOME of their own.
     /// </summary>
     public class HistoryFixture : IDisposable
     {
-        private static readonly string[] Kept = { FileSendSetting.ChatHistoryFileName, FileSendSetting.SettingFileName };
         public MainForm Main;
 
         public HistoryFixture()
         {
             Directory.CreateDirectory(FileSendSetting.SettingFolderPath);
-            foreach (string file in Kept)
-            {
-                if (File.Exists(file)) File.Move(file, file + ".kept");
-            }
             File.WriteAllText(FileSendSetting.ChatHistoryFileName, "not a database");
             // the update check at start would wait on DNS in fs-solo: a closed local port fails at once
             FileSendSetting setting = new FileSendSetting();
@@ -37,11 +32,6 @@ namespace FileSend.Tests
         public void Dispose()
         {
             Main.cnnChatHistory.Close();
-            foreach (string file in Kept)
-            {
-                File.Delete(file);
-                if (File.Exists(file + ".kept")) File.Move(file + ".kept", file);
-            }
         }
     }
 

@@ -207,7 +207,7 @@ namespace FileSend.Threads
         #region 文件操作
         private void EnsureInBaseFolder(string path)
         {
-            string root = Path.GetFullPath(this.baseFolder).TrimEnd('\\', '/') + "\\";
+            string root = Path.GetFullPath(this.baseFolder).TrimEnd('\\', '/') + Path.DirectorySeparatorChar;
             string full = Path.GetFullPath(path);
             if (!full.StartsWith(root, StringComparison.OrdinalIgnoreCase))
             {

@@ -111,7 +111,7 @@ namespace FileSend.Threads
                     return;
                 }
                 Thread.Sleep(100);
-            } while (CurrentLength < TotalLength);
+            } while (CurrentLength < TotalLength || MyState == ThreadStateEnum.SelfCancel);
         }
 
         //当用户取消时调用的函数
@@ -263,7 +263,7 @@ namespace FileSend.Threads
                     FileNode RemoteFN = (FileNode)RemoteFileNode;
                     if (!String.IsNullOrEmpty(RemoteFN.MD5))
                     {
-                        if (File.Exists(Environment.GetFolderPath(Environment.SpecialFolder.System) + "\\cryptdll.dll"))
+                        if (!SharedFunction.IsRunOnWindows() || File.Exists(Environment.GetFolderPath(Environment.SpecialFolder.System) + "\\cryptdll.dll"))
                         {
                             #region Item 00 检查断点
                             faForm.ChangeListViewItemText(newLvi, "检查断点中(Self)", 2);
@@ -298,7 +298,7 @@ namespace FileSend.Threads
                     FolderNode RemoteFN = (FolderNode)RemoteFileNode;
                     #region Item 00 检查断点
                     faForm.ChangeListViewItemText(newLvi, "检查断点中(Self)", 2);
-                    if (File.Exists(Environment.GetFolderPath(Environment.SpecialFolder.System) + "\\cryptdll.dll"))
+                    if (!SharedFunction.IsRunOnWindows() || File.Exists(Environment.GetFolderPath(Environment.SpecialFolder.System) + "\\cryptdll.dll"))
                     {
                         List<FileNode> localFiles = new List<FileNode>();
                         rootFolderNode.getFileOrder(localFiles);

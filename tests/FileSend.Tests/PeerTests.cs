@@ -1,0 +1,291 @@
+using System;
+using System.Diagnostics;
+using System.Drawing;
+using System.IO;
+using System.Net;
+using System.Net.Sockets;
+using System.Reflection;
+using System.Threading;
+using System.Windows.Forms;
+using FileSend;
+using FileSend.Forms;
+using Xunit;
+
+namespace FileSend.Tests
+{
+    /// <summary>
+    /// The jobs between peers, with the peer played on loopback: either by the test over the program's own
+    /// packets, or by the program itself listed as its own contact (a MainForm that is not loaded binds
+    /// no UDP port, so these run beside any other MainForm of the test run).
+    /// </summary>
+    public class PeerTests
+    {
+        private const BindingFlags Any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance;
+
+        private static object Call(object target, string method, params object[] args)
+        {
+            return target.GetType().GetMethod(method, Any).Invoke(target, args);
+        }
+
+        private static T Field<T>(object target, string name)
+        {
+            return (T)target.GetType().GetField(name, Any).GetValue(target);
+        }
+
+        private static bool PumpUntil(Func<bool> done, int ms)
+        {
+            for (DateTime end = DateTime.Now.AddMilliseconds(ms); !done(); Thread.Sleep(10))
+            {
+                if (DateTime.Now > end) return false;
+                Application.DoEvents();
+            }
+            return true;
+        }
+
+        private static string NewFolder()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "fs-peer-" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            return dir;
+        }
+
+        private static MainForm NewMain()
+        {
+            MainForm main = new MainForm();
+            main.MainSetting = new FileSendSetting();
+            IntPtr handle = main.Handle;
+            Call(main, "StartTcpListen");
+            Call(main, "InitUDPSender");
+            return main;
+        }
+
+        private static int TcpPort(MainForm main)
+        {
+            return ((IPEndPoint)main.TCPListener.LocalEndpoint).Port;
+        }
+
+        /// <summary>The program as its own online contact, as the list would hold it.</summary>
+        private static UserNode SelfPeer(MainForm main)
+        {
+            UserNode self = new UserNode(main);
+            self.UID = main.MainSetting.UID;
+            self.UserName = "自己";
+            self.IP = IPAddress.Loopback;
+            self.TcpPort = TcpPort(main);
+            main.htOnlineUsersList.Add(self.UID, self);
+            main.AddItemToList(self);
+            return self;
+        }
+
+        private static void Udp(MainForm main, string uid, SelfIPInfo.UDPType type, int tcpPort)
+        {
+            SelfIPInfo info = new SelfIPInfo();
+            info.UID = uid;
+            info.Type = type;
+            info.TcpPort = tcpPort;
+            Call(main, "HandleNewUdpConnectThread", new object[] { new object[] { info.ToByte(), new IPEndPoint(IPAddress.Loopback, 13144) } });
+        }
+
+        /// <summary>What the peer's TCP port receives, one object a connection (read off the UI thread).</summary>
+        private static System.Collections.Generic.Queue<object> Listen(TcpListener listener)
+        {
+            System.Collections.Generic.Queue<object> got = new System.Collections.Generic.Queue<object>();
+            new Thread(delegate()
+            {
+                while (true)
+                {
+                    TcpClient client = listener.AcceptTcpClient();
+                    object o = SharedFunction.TcpRevObject(client.GetStream());
+                    lock (got) got.Enqueue(o);
+                }
+            }) { IsBackground = true }.Start();
+            return got;
+        }
+
+        private static object Next(System.Collections.Generic.Queue<object> got)
+        {
+            Assert.True(PumpUntil(() => { lock (got) return got.Count > 0; }, 5000));
+            lock (got) return got.Dequeue();
+        }
+
+        // J1: it starts with its own settings and deletes the file named after -DEL
+        [Fact]
+        public void StartsWithOwnSettingsAndDeletesTheDelFile()
+        {
+            string home = NewFolder();
+            string doomed = Path.Combine(home, "FileSendUpdate.exe");
+            File.WriteAllText(doomed, "old");
+            string exe = typeof(MainForm).Assembly.Location;
+            // a network namespace of its own, so its UDP port is free whatever else this run has open
+            ProcessStartInfo psi = new ProcessStartInfo("unshare",
+                string.Format("-n sh -c 'ip link set lo up && exec mono \"$0\" -DEL \"$1\"' \"{0}\" \"{1}\"", exe, doomed));
+            psi.UseShellExecute = false;
+            psi.EnvironmentVariables["HOME"] = home;
+            psi.EnvironmentVariables["MONO_IOMAP"] = "all";
+            psi.EnvironmentVariables.Remove("XDG_CONFIG_HOME");
+            Process p = Process.Start(psi);
+            try
+            {
+                string setting = Path.Combine(home, ".config", "FileSend", "Setting.xml");
+                Assert.True(PumpUntil(() => !File.Exists(doomed) && File.Exists(setting), 30000));
+                Assert.False(p.HasExited);
+            }
+            finally
+            {
+                p.Kill();
+            }
+        }
+
+        // J2: a peer answering on UDP gets this side's profile, sends its own, is listed with name and
+        // avatar, stays listed while it announces itself, and goes when it says offline
+        [Fact]
+        public void PeerIsListedWithNameAndAvatarAndLeavesOnOffline()
+        {
+            MainForm main = NewMain();
+            TcpListener peer = new TcpListener(IPAddress.Loopback, 0);
+            peer.Start();
+            int peerPort = ((IPEndPoint)peer.LocalEndpoint).Port;
+            IPEndPoint mainEP = new IPEndPoint(IPAddress.Loopback, TcpPort(main));
+            System.Collections.Generic.Queue<object> got = Listen(peer);
+
+            Udp(main, "PEER000000000001", SelfIPInfo.UDPType.Respond, peerPort);
+            UserInfoNode mine = (UserInfoNode)Next(got);
+            UserInfoNode info = new UserInfoNode();
+            info.UID = "PEER000000000001";
+            info.UserName = "小王";
+            info.PersonalNote = "在线";
+            info.SoftVersion = "1.0";
+            SharedFunction.TcpThreadSendObj(info, mainEP);
+            Assert.True(PumpUntil(() => main.htOnlineUsersList.ContainsKey(info.UID), 5000));
+            Assert.Equal("HeadIcon|" + mainEP.Port, Next(got));
+            SharedFunction.TcpThreadSendObj(SharedFunction.ToBase64String(new Bitmap(150, 150)), mainEP);
+            ListView users = Field<ListView>(main, "lvUsers");
+            ListViewItem item = users.Items[info.UID];
+            Assert.True(PumpUntil(() => item.ImageKey == info.UID, 5000));
+
+            Assert.Equal(main.MainSetting.UID, mine.UID);
+            Assert.Equal(new[] { "小王", "在线", "陌生人" }, new[] { item.Text, item.SubItems[1].Text, item.Group.Name });
+            // a later profile from the listed stranger is taken even while its answer is awaited
+            Udp(main, info.UID, SelfIPInfo.UDPType.Respond, peerPort);
+            Next(got);
+            info.UserName = "小王2";
+            SharedFunction.TcpThreadSendObj(info, mainEP);
+            Assert.True(PumpUntil(() => item.Text == "小王2", 5000));
+            UserNode un = (UserNode)main.htOnlineUsersList[info.UID];
+            un.LastHeartBeatTime = DateTime.Now.AddMinutes(-1);
+            Udp(main, info.UID, SelfIPInfo.UDPType.Online, peerPort);
+            Assert.True((DateTime.Now - un.LastHeartBeatTime).TotalSeconds < 5);
+            Udp(main, info.UID, SelfIPInfo.UDPType.Offline, peerPort);
+            Assert.False(main.htOnlineUsersList.ContainsKey(info.UID));
+            Assert.False(users.Items.ContainsKey(info.UID));
+        }
+
+        // J3: a message goes over TCP into the contact's chat window, and the typing status arrives
+        [Fact]
+        public void MessageAndTypingStatusReachTheChatWindow()
+        {
+            MainForm main = NewMain();
+            UserNode self = SelfPeer(main);
+            self.ShowChatForm(main);
+            ChatForm chat = self.UserChatForm;
+            DateTime before = chat.LastRevWriteStatusTime;
+
+            chat.SendChatMessage(new MessageNode("你好，J3", chat.Font, Color.Red));
+            SharedFunction.TcpSendString(self.MyIPEndPoint, "Writing");
+            RichTextBox received = Field<RichTextBox>(chat, "rtbRecive");
+
+            Assert.True(PumpUntil(() => received.Text.Contains("你好，J3") && chat.LastRevWriteStatusTime > before, 5000));
+            chat.Dispose();
+        }
+
+        // J4: a folder is sent, accepted into the save folder and resumed from what is already there
+        [Fact]
+        public void FolderIsAcceptedIntoSaveFolderAndResumed()
+        {
+            string dir = NewFolder();
+            string src = Path.Combine(dir, "src");
+            string save = Path.Combine(dir, "save");
+            Directory.CreateDirectory(Path.Combine(src, "sub"));
+            Directory.CreateDirectory(Path.Combine(save, "src", "sub"));
+            byte[] data = new byte[300000];
+            new Random(4).NextBytes(data);
+            File.WriteAllBytes(Path.Combine(src, "sub", "big.bin"), data);
+            File.WriteAllText(Path.Combine(src, "a.txt"), "a");
+            byte[] half = new byte[100000];
+            Array.Copy(data, half, half.Length);
+            File.WriteAllBytes(Path.Combine(save, "src", "sub", "big.bin"), half);
+            MainForm main = NewMain();
+            UserNode self = SelfPeer(main);
+            self.ShowChatForm(main);
+            ChatForm chat = self.UserChatForm;
+            chat.SaveFolderPath = save;
+            ListView revList = Field<ListView>(chat, "lvRevFile");
+            ListView sendList = Field<ListView>(chat, "lvSendFile");
+
+            Call(chat, "SendFolder", src);
+            Assert.True(PumpUntil(() => revList.Items.Count == 1, 5000));
+            Threads.RevFileThread rev = (Threads.RevFileThread)revList.Items[0].Tag;
+            Call(chat, "btnRevAll_Click", null, EventArgs.Empty);
+
+            Assert.True(PumpUntil(() => revList.Items.Count + sendList.Items.Count == 0, 20000));
+            Assert.Equal(data, File.ReadAllBytes(Path.Combine(save, "src", "sub", "big.bin")));
+            Assert.Equal("a", File.ReadAllText(Path.Combine(save, "src", "a.txt")));
+            Assert.Equal(half.Length, rev.BreakPointLength);
+            chat.Dispose();
+        }
+
+        // J6: blacklist, move back to a group (becoming a friend), and the remark-name display mode
+        [Fact]
+        public void ContactIsBlacklistedMovedAndShownByRemarkName()
+        {
+            MainForm main = NewMain();
+            main.MainSetting.IsShowBlacklistGroup = true;
+            UserNode self = SelfPeer(main);
+            self.RemarkName = "老王";
+            ListViewItem item = self.ItemInListView;
+            IntPtr listHandle = Field<ListView>(main, "lvUsers").Handle;
+            item.Selected = true;
+
+            Call(main, "移至黑名单ToolStripMenuItem_Click", null, EventArgs.Empty);
+            Assert.Equal(new object[] { "黑名单", "黑名单", false }, new object[] { self.GroupName, item.Group.Name, self.IsUserOnline() });
+            item.Selected = true;
+            Call(main, "移动联系人至ToolStripMenuItem_DropDownItemClicked", null, new ToolStripItemClickedEventArgs(new ToolStripMenuItem("我的好友")));
+            Assert.Equal(new object[] { "我的好友", "我的好友", true }, new object[] { self.GroupName, item.Group.Name, main.htFriendList.ContainsKey(self.UID) });
+
+            ToolStripItem byNick = Field<ToolStripItem>(main, "显示昵称ToolStripMenuItem");
+            ToolStripItem byRemark = Field<ToolStripItem>(main, "显示备注姓名ToolStripMenuItem");
+            Call(main, "名称显示ToolStripMenuItem_DropDownItemClicked", null, new ToolStripItemClickedEventArgs(byNick));
+            Assert.Equal("自己", item.Text);
+            Call(main, "名称显示ToolStripMenuItem_DropDownItemClicked", null, new ToolStripItemClickedEventArgs(byRemark));
+            Assert.Equal("老王", item.Text);
+        }
+
+        // J11: the about box opens, and the friends saved on exit come back with group and remark
+        [Fact]
+        public void AboutOpensAndSavedFriendsComeBack()
+        {
+            string file = FileSendSetting.FriendListFileName;
+            byte[] kept = File.Exists(file) ? File.ReadAllBytes(file) : null;
+            try
+            {
+                MainForm main = NewMain();
+                UserNode self = SelfPeer(main);
+                self.GroupName = "我的好友";
+                self.RemarkName = "老王";
+                main.htFriendList.Add(self.UID, self);
+                Call(main, "关于ToolStripMenuItem_Click", null, EventArgs.Empty);
+                Assert.True(Field<Form>(main, "frmAbout").Visible);
+                Assert.True((bool)Call(main, "SaveFriendInfo"));
+
+                MainForm next = NewMain();
+                Call(next, "ReadFriendInfo");
+                UserNode back = (UserNode)next.htFriendList[self.UID];
+                Assert.Equal(new object[] { "自己", "老王", "我的好友", false }, new object[] { back.UserName, back.RemarkName, back.ItemInListView.Group.Name, back.IsUserOnline() });
+            }
+            finally
+            {
+                if (kept != null) File.WriteAllBytes(file, kept); else File.Delete(file);
+            }
+        }
+    }
+}
