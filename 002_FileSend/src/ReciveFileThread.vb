@@ -313,8 +313,8 @@ Partial Public Class ReciveFileThread
     Private Sub EnsureUnderBasePath(ByVal fullName As String)
         ' The trailing "\" stops "C:\Save" from matching "C:\SaveOther\x".
         Dim baseFull As String = Path.GetFullPath(Me.basePath & "\")
-        If Not baseFull.EndsWith("\") Then
-            baseFull &= "\"
+        If Not baseFull.EndsWith(Path.DirectorySeparatorChar) Then
+            baseFull &= Path.DirectorySeparatorChar
         End If
         If Not Path.GetFullPath(fullName).StartsWith(baseFull, StringComparison.OrdinalIgnoreCase) Then
             Throw New IOException("路径超出保存目录: " & fullName)
@@ -505,7 +505,7 @@ Partial Public Class ReciveFileThread
                 newListViewItem.ForeColor = FileSysNode.InfoColor.SuccessColor
 
                 Try
-                    My.Computer.Audio.Play("Sound\DownloadComplete.wav", AudioPlayMode.Background)
+                    If File.Exists("Sound\DownloadComplete.wav") Then My.Computer.Audio.Play("Sound\DownloadComplete.wav", AudioPlayMode.Background)
                 Catch ex As Exception
                 End Try
                 reciveStream.WriteByte(1)
@@ -541,7 +541,7 @@ Partial Public Class ReciveFileThread
 
             reciveStream.Close()
             If Not RevProgressBar Is Nothing Then
-                sForm.lvRevFiles.Controls.Remove(RevProgressBar)
+                If Not sForm.IsDisposed Then sForm.Invoke(New frmChat.AddMyProcessBarDelegate(AddressOf sForm.lvRevFiles.Controls.Remove), RevProgressBar)
                 RevProgressBar.Dispose()
                 sForm.htRevProgressBars.Remove(threadName)
             End If
@@ -561,5 +561,113 @@ Partial Public Class ReciveFileThread
         newListViewItem.ListView.Focus()
         newListViewItem.Selected = True
     End Sub
+#Region "日志与 frmFileSR"
+    Private fsrForm As frmFileSR
+
+    Private Sub RevPushResult(ByVal msg As String, ByVal msgColor As Color)
+        If sForm IsNot Nothing Then
+            sForm.PushResult(msg, msgColor)
+        Else
+            fsrForm.Invoke(New frmFileSR.PushResultDelegate(AddressOf fsrForm.PushResult), msg, msgColor)
+        End If
+    End Sub
+
+    Public Sub New(ByVal ToRevFolder As FileSysNode.FolderNode, ByVal FileSRForm As frmFileSR, ByVal RevFileSocketsHashTable As Hashtable, ByVal cTcpClient As System.Net.Sockets.TcpClient)
+        rootNode = ToRevFolder
+        RevType = FileSysNode.TransType.Folder
+        threadName = rootNode.FullName
+        TotalLength = rootNode.getLength()
+        InitFileSR(FileSRForm, RevFileSocketsHashTable, cTcpClient)
+    End Sub
+
+    Public Sub New(ByVal ToRevFile As FileSysNode.FileNode, ByVal FileSRForm As frmFileSR, ByVal RevFileSocketsHashTable As Hashtable, ByVal cTcpClient As System.Net.Sockets.TcpClient)
+        revFileNode = ToRevFile
+        RevType = FileSysNode.TransType.File
+        threadName = revFileNode.FullName
+        TotalLength = revFileNode.Length
+        InitFileSR(FileSRForm, RevFileSocketsHashTable, cTcpClient)
+    End Sub
+
+    Private Sub InitFileSR(ByVal FileSRForm As frmFileSR, ByVal RevFileSocketsHashTable As Hashtable, ByVal cTcpClient As System.Net.Sockets.TcpClient)
+        fsrForm = FileSRForm
+        htSockets = RevFileSocketsHashTable
+        remoteTcpClient = cTcpClient
+        remoteVersion = SendFileThread.GetRemoteVersion(FileSRForm)
+        IsSupport断点续传 = remoteVersion >= New Version("2.1.3.0")
+        newListViewItem = fsrForm.lvFiles.Items(threadName)
+        trdRev = New Thread(AddressOf RunFileSR)
+    End Sub
+
+    ''' <summary>
+    ''' frmFileSR 中的接收: 等用户接受或拒绝(列表项颜色), 接收到保存目录, 没有排队与进度条.
+    ''' 暂停(等待色)使 RevFile 停在读数据的循环中.
+    ''' </summary>
+    Private Sub RunFileSR()
+        Dim reciveStream As Net.Sockets.NetworkStream = remoteTcpClient.GetStream
+        Try
+            htSockets.Add(threadName, remoteTcpClient.Client)
+            Do While newListViewItem.ForeColor = FileSysNode.InfoColor.WaitColor
+                Thread.Sleep(100)
+                If Not remoteTcpClient.Client.Connected Then Throw New Exception("连接中断")
+            Loop
+            If newListViewItem.ForeColor <> FileSysNode.InfoColor.AcceptColor Then
+                reciveStream.WriteByte(0)
+                newListViewItem.SubItems(2).Text = "已拒绝"
+                Exit Sub
+            End If
+            reciveStream.WriteByte(1)
+            Dim trdPause As New Thread(AddressOf WatchPauseFileSR)
+            trdPause.IsBackground = True
+            trdPause.Start()
+            basePath = fsrForm.txtSaveDir.Text
+            Select Case RevType
+                Case FileSysNode.TransType.File
+                    Dim FullName As String = basePath & revFileNode.RelativeName
+                    RevFile(FullName, revFileNode, reciveStream)
+                    File.SetAttributes(FullName, revFileNode.Attributes)
+                Case FileSysNode.TransType.Folder
+                    Dim FullName As String = basePath & "\" & rootNode.Name & "\"
+                    EnsureUnderBasePath(FullName)
+                    FileSysNode.FileSystem.CreateMultiFolder(FullName)
+                    RevFolder(rootNode, FullName)
+                    Dim revFileList As New List(Of FileSysNode.FileNode)
+                    rootNode.getFileOrder(revFileList)
+                    For Each fn As FileSysNode.FileNode In revFileList
+                        RevFile(basePath & fn.RelativeName, fn, reciveStream)
+                        File.SetAttributes(basePath & fn.RelativeName, fn.Attributes)
+                    Next
+            End Select
+            If cPosition = TotalLength Then
+                newListViewItem.ForeColor = FileSysNode.InfoColor.SuccessColor
+                reciveStream.WriteByte(1)
+            Else
+                newListViewItem.ForeColor = FileSysNode.InfoColor.ErrorColor
+                reciveStream.WriteByte(0)
+            End If
+        Catch ex As Exception
+            newListViewItem.ForeColor = FileSysNode.InfoColor.ErrorColor
+            RevPushResult(ex.Message, Color.Red)
+            RevPushResult(String.Format("文件(夹) {0} 接收出错!", threadName), Color.Red)
+        Finally
+            htSockets.Remove(threadName)
+            reciveStream.Close()
+            Select Case newListViewItem.ForeColor
+                Case FileSysNode.InfoColor.SuccessColor
+                    newListViewItem.SubItems(2).Text = "完成"
+                    newListViewItem.SubItems(3).Text = "100%"
+                Case FileSysNode.InfoColor.ErrorColor
+                    If newListViewItem.SubItems(2).Text <> "已拒绝" Then newListViewItem.SubItems(2).Text = "错误"
+            End Select
+        End Try
+    End Sub
+
+    Private Sub WatchPauseFileSR()
+        Do While htSockets.ContainsKey(threadName)
+            IsPause = newListViewItem.ForeColor = FileSysNode.InfoColor.WaitColor
+            Thread.Sleep(100)
+        Loop
+        IsPause = False
+    End Sub
+#End Region
 End Class
 End Namespace

@@ -266,7 +266,7 @@ Partial Public Class SendFileThread
                     End SyncLock
                 End If
                 If Not SendProgressBar Is Nothing Then
-                    sForm.lvSendFiles.Controls.Remove(SendProgressBar)
+                    If Not sForm.IsDisposed Then sForm.Invoke(New frmChat.AddMyProcessBarDelegate(AddressOf sForm.lvSendFiles.Controls.Remove), SendProgressBar)
                     SendProgressBar.Dispose()
                     sForm.htSendProgressBars.Remove(threadName)
                 End If
@@ -293,5 +293,57 @@ Partial Public Class SendFileThread
         newListViewItem.Selected = True
 
     End Sub
+#Region "日志与 frmFileSR"
+    Private fsrForm As frmFileSR
+
+    Private Sub SendPushResult(ByVal msg As String, ByVal msgColor As Color)
+        If sForm IsNot Nothing Then
+            sForm.PushResult(msg, msgColor)
+        ElseIf fsrForm IsNot Nothing Then
+            fsrForm.Invoke(New frmFileSR.PushResultDelegate(AddressOf fsrForm.PushResult), msg, msgColor)
+        Else
+            frmMain.PushDebugMessage(msg)
+        End If
+    End Sub
+
+    Public Sub New(ByVal ToSendFile As FileSysNode.FileNode, ByVal FileSRForm As frmFileSR, ByVal SendFileSocketsHashTable As Hashtable)
+        Me.New(ToSendFile, FileSRForm.remoteIPEndPoint, GetRemoteVersion(FileSRForm))
+        InitFileSR(FileSRForm, SendFileSocketsHashTable)
+    End Sub
+
+    Public Sub New(ByVal ToSendFolder As FileSysNode.FolderNode, ByVal FileSRForm As frmFileSR, ByVal SendFileSocketsHashTable As Hashtable)
+        Me.New(ToSendFolder, FileSRForm.remoteIPEndPoint, GetRemoteVersion(FileSRForm))
+        InitFileSR(FileSRForm, SendFileSocketsHashTable)
+    End Sub
+
+    ''' <summary>
+    ''' 对方的版本(主面板用户列表的第五列)
+    ''' </summary>
+    Friend Shared Function GetRemoteVersion(ByVal FileSRForm As frmFileSR) As Version
+        Return New Version(FileSRForm.faForm.lvUsers.Items(FileSRForm.remoteIPEndPoint.Address.ToString).SubItems(4).Text)
+    End Function
+
+    Private Sub InitFileSR(ByVal FileSRForm As frmFileSR, ByVal SendFileSocketsHashTable As Hashtable)
+        fsrForm = FileSRForm
+        htSockets = SendFileSocketsHashTable
+        newListViewItem = fsrForm.lvFiles.Items(threadName)
+        trdSend = New Threading.Thread(AddressOf RunFileSR)
+    End Sub
+
+    ''' <summary>
+    ''' frmFileSR 的列表只显示结果: Run 发送(没有聊天窗口时不显示进度), 然后从任务表中移去
+    ''' </summary>
+    Private Sub RunFileSR()
+        Run()
+        htSockets.Remove(threadName)
+        If newListViewItem.ForeColor = FileSysNode.InfoColor.ErrorColor Then
+            newListViewItem.SubItems(2).Text = "错误"
+        Else
+            newListViewItem.ForeColor = FileSysNode.InfoColor.SuccessColor
+            newListViewItem.SubItems(2).Text = "完成"
+            newListViewItem.SubItems(3).Text = "100%"
+        End If
+    End Sub
+#End Region
 End Class
 End Namespace

@@ -96,6 +96,23 @@ Public Class frmFace
         t.Start()
     End Sub
 
+    Private Delegate Sub AddTabDelegate(ByVal key As String, ByVal text As String)
+
+    ''' <summary>
+    ''' One tab for each folder under Face, named after it, holding the folder's pictures.
+    ''' </summary>
+    Private Sub AddTab()
+        Dim faceDir As New DirectoryInfo(Path.Combine(Application.StartupPath, "Face"))
+        If Not faceDir.Exists Then
+            DrawNoFaceString()
+            Exit Sub
+        End If
+        For Each di As DirectoryInfo In faceDir.GetDirectories()
+            Invoke(New AddTabDelegate(AddressOf tcFaces.TabPages.Add), New Object() {di.Name, di.Name})
+            AddFace(di)
+        Next
+    End Sub
+
     Private Sub AddFace(ByVal dirInfo As DirectoryInfo)
         Try
             Dim i As Integer = 0
@@ -134,7 +151,11 @@ Public Class frmFace
         Invoke(New frmChat.AddLabelDelegate(AddressOf Controls.Add), New Object() {lb})
     End Sub
 
+    Private IsClosing As Boolean
     Private Sub frmFace_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.LostFocus, tcFaces.LostFocus
+        ' Under Mono, Close itself takes the focus away again and would come back here.
+        If IsClosing Then Exit Sub
+        IsClosing = True
         Me.Close()
     End Sub
 

@@ -128,9 +128,12 @@ Public Class frmSetting
 
         ' Opened read-only. Autostart counts as on only when the value equals the executable path
         ' followed by " -Setup".
-        Dim subKey As RegistryKey = My.Computer.Registry.LocalMachine
-        subKey = subKey.OpenSubKey(autoRunKeyPath, False)
-        Dim autoRunStr As String = subKey.GetValue("小驴快运")
+        Dim autoRunStr As String = String.Empty
+        If frmMain.IsRunOnWindows Then
+            Dim subKey As RegistryKey = My.Computer.Registry.LocalMachine
+            subKey = subKey.OpenSubKey(autoRunKeyPath, False)
+            autoRunStr = subKey.GetValue("小驴快运")
+        End If
         If autoRunStr <> String.Empty AndAlso autoRunStr = Application.ExecutablePath & " -Setup" Then
             cbAutoRun.Checked = True
         Else
@@ -263,7 +266,7 @@ Public Class frmSetting
 
         ' Tag holds the state at open time, so the registry is only touched when the box was
         ' toggled.
-        If cbAutoRun.Checked <> CBool(cbAutoRun.Tag) Then
+        If cbAutoRun.Checked <> CBool(cbAutoRun.Tag) AndAlso frmMain.IsRunOnWindows Then
             Dim subKey As RegistryKey = My.Computer.Registry.LocalMachine
             subKey = subKey.OpenSubKey(autoRunKeyPath, True)
             If cbAutoRun.Checked Then

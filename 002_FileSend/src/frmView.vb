@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 
 Namespace FileSend
 Public Class frmView
-    Dim RootNode As FolderNode
+    Dim RootNode As FileSysNode.FolderNode
     Dim faForm As frmResources
     Dim newIP As String
     Dim newPort As Integer
@@ -15,7 +15,7 @@ Public Class frmView
 #End Region
 
 #Region " 初始化 "
-    Sub New(ByVal newFN As FolderNode, ByVal fatherForm As frmResources, ByVal tmpIP As String, ByVal tmpPort As Integer)
+    Sub New(ByVal newFN As FileSysNode.FolderNode, ByVal fatherForm As frmResources, ByVal tmpIP As String, ByVal tmpPort As Integer)
         InitializeComponent()
 
         Me.RootNode = newFN
@@ -30,6 +30,8 @@ Public Class frmView
         ' Kept hidden while the worker fills it; shown again at the end of the root call.
         Me.tvResources.Visible = False
         Dim nodeRoot As TreeNode = Me.tvResources.Nodes.Add(Me.RootNode.Name, Me.RootNode.Name, "Folder")
+        ' The worker Invokes on this form, which needs its window handle before it is shown.
+        Me.CreateHandle()
         AddNodeToTree(nodeRoot, Me.RootNode)
         ' The designer title contains a {0} placeholder for the root folder name.
         Me.Text = String.Format(Me.Text, Me.RootNode.Name)
@@ -38,7 +40,7 @@ Public Class frmView
 #End Region
 
 #Region " 添加TreeNode的多线程方法 "
-    Private Sub AddNodeToTree(ByVal newTreeNode As TreeNode, ByVal newFolderNode As FolderNode)
+    Private Sub AddNodeToTree(ByVal newTreeNode As TreeNode, ByVal newFolderNode As FileSysNode.FolderNode)
         Dim t As New Threading.Thread(AddressOf _AddNodeToTree)
         t.Start(New Object() {newTreeNode, newFolderNode})
     End Sub
@@ -50,7 +52,7 @@ Public Class frmView
             Dim objs As Object() = CType(obj, Object())
 
             Dim CurrentNode As TreeNode = CType(objs(0), TreeNode)
-            Dim currentNodeFolder As FolderNode = CType(objs(1), FolderNode)
+            Dim currentNodeFolder As FileSysNode.FolderNode = CType(objs(1), FileSysNode.FolderNode)
             Application.DoEvents()
 
             '添加文件

@@ -10,7 +10,18 @@ Module mdlGetIconFromFile
     '调用用户的API
     Private Declare Function DrawIcon Lib "user32" (ByVal hdc As Long, ByVal x As Long, ByVal y As Long, ByVal hIcon As Long) As Long
     '调用用户提取图标的API
-    Private Declare Function ExtractIcon Lib "shell32" Alias "ExtractIconEx" (ByVal lpszFile As String, ByVal niconIndex As Integer, ByRef phiconLarge As IntPtr, ByRef phiconSmall As IntPtr, ByVal nIcons As Integer) As Long
+    Private Declare Function ExtractIconEx Lib "shell32" Alias "ExtractIconEx" (ByVal lpszFile As String, ByVal niconIndex As Integer, ByRef phiconLarge As IntPtr, ByRef phiconSmall As IntPtr, ByVal nIcons As Integer) As Long
+    ' Off Windows there is no shell32: every icon is a blank one.
+    Private ReadOnly BlankLargeIcon As IntPtr = New Bitmap(32, 32).GetHicon()
+    Private ReadOnly BlankSmallIcon As IntPtr = New Bitmap(16, 16).GetHicon()
+    Private Function ExtractIcon(ByVal lpszFile As String, ByVal niconIndex As Integer, ByRef phiconLarge As IntPtr, ByRef phiconSmall As IntPtr, ByVal nIcons As Integer) As Long
+        If Not frmMain.IsRunOnWindows Then
+            phiconLarge = BlankLargeIcon
+            phiconSmall = BlankSmallIcon
+            Return 1
+        End If
+        Return ExtractIconEx(lpszFile, niconIndex, phiconLarge, phiconSmall, nIcons)
+    End Function
     '释放内存中图标所占的资源
     Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As Long) As Long
     '获取全路径的大图标

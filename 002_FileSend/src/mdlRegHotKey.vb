@@ -39,9 +39,11 @@ Module mdlRegHotKey
     ''' zero when registration fails.
     ''' </summary>
     Public Function AddHotKey(ByVal hwnd As IntPtr, ByVal keyID As Integer, ByVal Shift As fskeyMod, ByVal KeyCode As Integer) As Integer
+        If Not frmMain.IsRunOnWindows Then Return 0
         Return RegisterHotKey(hwnd, keyID, CInt(Shift), KeyCode)
     End Function
     Public Function DelHotKey(ByVal hwnd As IntPtr, ByVal keyID As Integer) As Integer
+        If Not frmMain.IsRunOnWindows Then Return 0
         Return UnregisterHotKey(hwnd, keyID)
     End Function
     Public Function keyWndproc(ByVal hwnd As IntPtr, ByVal Msg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer

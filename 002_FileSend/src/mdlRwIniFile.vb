@@ -2,8 +2,10 @@ Imports System.IO
 
 Namespace FileSend
 Module mdlRwIniFile
+#If Not PROFILE_STUB Then
     Private Declare Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
     Private Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
+#End If
     Friend Function ReadIni(ByVal strSectionName As String, ByVal strKeyName As String, ByVal fileName As String) As String
         ' The value is written into this buffer of 255 NULs. Longer values are cut to 254
         ' characters, and a missing key yields "" once the NULs are stripped.
