@@ -185,16 +185,20 @@ namespace FileSend.Tests
         public void MessageAndTypingStatusReachTheChatWindow()
         {
             MainForm main = NewMain();
+            Call(main, "CrateHistoryDatabase");
+            Call(main, "OpenHistoryDatabase");
             UserNode self = SelfPeer(main);
             self.ShowChatForm(main);
             ChatForm chat = self.UserChatForm;
             DateTime before = chat.LastRevWriteStatusTime;
 
-            chat.SendChatMessage(new MessageNode("你好，J3", chat.Font, Color.Red));
+            // through the send box, whose Rtf carries the text to the message
+            Field<RichTextBox>(chat, "rtbSend").Text = "你好，J3 {\\}";
+            Call(chat, "btnSend_Click", null, EventArgs.Empty);
             SharedFunction.TcpSendString(self.MyIPEndPoint, "Writing");
             RichTextBox received = Field<RichTextBox>(chat, "rtbRecive");
 
-            Assert.True(PumpUntil(() => received.Text.Contains("你好，J3") && chat.LastRevWriteStatusTime > before, 5000));
+            Assert.True(PumpUntil(() => received.Text.Contains("你好，J3 {\\}") && chat.LastRevWriteStatusTime > before, 5000));
             chat.Dispose();
         }
 
