@@ -2069,8 +2069,8 @@ namespace FileSend
                         return;
                     }
                     tmpUN.UserName = remoteUserInfo.UserName;
-                    tmpUN.RefrushShow();
                     tmpUN.PersonalNote = remoteUserInfo.PersonalNote;
+                    tmpUN.RefrushShow();
                     tmpUN.OSVersion = remoteUserInfo.OSVersion;
                     tmpUN.OSVersionString = remoteUserInfo.OSVersionString;
                     tmpUN.SoftVersion = new Version(remoteUserInfo.SoftVersion);

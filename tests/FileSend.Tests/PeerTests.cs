@@ -171,6 +171,10 @@ namespace FileSend.Tests
             info.UserName = "小王2";
             SharedFunction.TcpThreadSendObj(info, mainEP);
             Assert.True(PumpUntil(() => item.Text == "小王2", 5000));
+            // and a new note from the listed peer shows at once
+            info.PersonalNote = "忙";
+            SharedFunction.TcpThreadSendObj(info, mainEP);
+            Assert.True(PumpUntil(() => item.SubItems[1].Text == "忙", 5000));
             UserNode un = (UserNode)main.htOnlineUsersList[info.UID];
             un.LastHeartBeatTime = DateTime.Now.AddMinutes(-1);
             Udp(main, info.UID, SelfIPInfo.UDPType.Online, peerPort);
@@ -185,6 +189,7 @@ namespace FileSend.Tests
         public void MessageAndTypingStatusReachTheChatWindow()
         {
             MainForm main = NewMain();
+            Directory.CreateDirectory(FileSendSetting.SettingFolderPath);
             Call(main, "CrateHistoryDatabase");
             Call(main, "OpenHistoryDatabase");
             UserNode self = SelfPeer(main);
