@@ -970,7 +970,7 @@ namespace FileSend
         /// <summary>
         /// 拖动图片文件到头像
         /// </summary>
-        private void pbUserHead_DragEnter(object sender, DragEventArgs e)
+        internal void pbUserHead_DragEnter(object sender, DragEventArgs e)
         {
             if (e.Data.GetDataPresent(DataFormats.FileDrop))
             {

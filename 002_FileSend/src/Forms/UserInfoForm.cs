@@ -471,24 +471,7 @@ namespace FileSend.Forms
         private void pbHead_DragEnter(object sender, DragEventArgs e)
         {
             e.Effect = DragDropEffects.None;
-            if (e.Data.GetDataPresent(DataFormats.FileDrop))
-            {
-                string[] DropFiles = (string[])e.Data.GetData(DataFormats.FileDrop, false);
-                if (DropFiles.Length == 1)
-                {
-                    switch (Path.GetExtension(DropFiles[0]).ToUpper())
-                    {
-                        case ".JPG":
-                        case ".BMP":
-                        case ".GIF":
-                        case ".ICO":
-                        case ".PNG":
-                        case ".TIF":
-                            e.Effect = DragDropEffects.Copy;
-                            break;
-                    }
-                }
-            }
+            faForm.pbUserHead_DragEnter(sender, e);
         }
 
         /// <summary>
