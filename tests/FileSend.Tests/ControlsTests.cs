@@ -1,6 +1,7 @@
 using System;
 using System.Diagnostics;
 using System.Drawing;
+using System.Linq;
 using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
@@ -23,17 +24,24 @@ namespace FileSend.Tests
             }
         }
 
+        // J7: the palette opened by 更改外观 stays open while it is used, its swatch recolours every open
+        // window at once, and a click on another window of the program closes it
         [Fact]
-        public void ColorSwatchRecoloursEveryOpenWindowAtOnce()
+        public void PaletteStaysOpenRecoloursEveryOpenWindowAndClosesOnAClickElsewhere()
         {
             MainForm main = new MainForm();
             main.MainSetting = new FileSendSetting();
             MyForm chat = new MyForm();
             MyForm history = new MyForm();
+            chat.StartPosition = FormStartPosition.Manual;
+            chat.Bounds = new Rectangle(700, 500, 300, 200);
             chat.Show();
             history.Show();
-            ColorForm palette = new ColorForm(main);
-            palette.Show();
+            ((ToolStripButton)typeof(MainForm).GetField("btnFormColor", BindingFlags.NonPublic | BindingFlags.Instance)
+                .GetValue(main)).PerformClick();
+            ColorForm palette = Application.OpenForms.OfType<ColorForm>().Single();
+            Pump(500);
+            Assert.True(palette.Visible);
 
             Label pink = (Label)palette.Controls.Find("Label4", true)[0];
             typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance)
@@ -42,7 +50,9 @@ namespace FileSend.Tests
             Assert.Equal(Color.Pink, MyForm.AllBackColor);
             Assert.Equal(Color.Pink, chat.BackColor);
             Assert.Equal(Color.Pink, history.BackColor);
-            palette.Dispose();
+            Process.Start("xdotool", "mousemove 850 600 click 1").WaitForExit();
+            Pump(500);
+            Assert.True(palette.IsDisposed);
             chat.Dispose();
             history.Dispose();
         }

@@ -12,11 +12,12 @@ namespace FileSend.Forms
 	/// <summary>
 	/// Summary description for ColorForm.
 	/// </summary>
-	public class ColorForm : Form
+	public class ColorForm : Form, IMessageFilter
 	{
 		private MainForm faForm;
 		private Point startLocation;
 		private bool HasLocation;
+		private bool IsClickedOutside;
 		
 		#region 捎带的私有函数
 
@@ -140,6 +141,11 @@ namespace FileSend.Forms
 			
 			// 启动定时器, 检查活动状态.
 			tmrCheckActive.Enabled = true;
+			// Under Mono (no window manager) a click on another window does not make it active: the palette watches the clicks.
+			if (!SharedFunction.IsRunOnWindows())
+			{
+				Application.AddMessageFilter(this);
+			}
 		}
 		
 		/// <summary>
@@ -205,11 +211,23 @@ namespace FileSend.Forms
 		{
 			// ActiveForm is null when another application has focus, so switching away also closes
 			// the palette.
-			if (Form.ActiveForm == null || Form.ActiveForm.Handle != Handle)
+			if (SharedFunction.IsRunOnWindows() ? Form.ActiveForm == null || Form.ActiveForm.Handle != Handle : IsClickedOutside)
 			{
+				Application.RemoveMessageFilter(this);
 				this.Close();
 				this.Dispose();
 			}
+		}
+		
+		/// <summary>
+		/// 鼠标在程序的其它窗口按下.
+		/// </summary>
+		bool IMessageFilter.PreFilterMessage(ref Message m)
+		{
+			Control target = Control.FromChildHandle(m.HWnd);
+			// WM_LBUTTONDOWN, WM_RBUTTONDOWN
+			IsClickedOutside |= (m.Msg == 0x201 || m.Msg == 0x204) && target != null && target.FindForm() != this;
+			return false;
 		}
 		
 		private void lblRndColor_Click(object sender, EventArgs e)
