@@ -207,6 +207,29 @@ namespace FileSend.Tests
             chat.Dispose();
         }
 
+        // J3/J4/J9: system lines show in the chat window, and the user's clipboard (several lines of RTF) stays as it was
+        [Fact]
+        public void SystemLineShowsWithMultiLineRtfOnTheClipboard()
+        {
+            MainForm main = NewMain();
+            UserNode self = SelfPeer(main);
+            self.ShowChatForm(main);
+            ChatForm chat = self.UserChatForm;
+            RichTextBox send = Field<RichTextBox>(chat, "rtbSend");
+            send.Text = "one\ntwo";
+            send.SelectAll();
+            send.Copy();
+
+            string before = Clipboard.GetText();
+            chat.InsertSystemMessage("对方拒绝接收文件", ChatForm.InfoIcon.Warning);
+            chat.InsertSystemMessage("您向对方发送了一个窗口振动", ChatForm.InfoIcon.Information);
+            string text = Field<RichTextBox>(chat, "rtbRecive").Text;
+            Assert.Contains("对方拒绝接收文件", text);
+            Assert.Contains("您向对方发送了一个窗口振动", text);
+            Assert.Equal(before, Clipboard.GetText());
+            chat.Dispose();
+        }
+
         // J4: a folder is sent, accepted into the save folder and resumed from what is already there
         [Fact]
         public void FolderIsAcceptedIntoSaveFolderAndResumed()

@@ -775,7 +775,11 @@ namespace FileSend.Forms
         private delegate void InsertSystemMessageDelegate(string msg, InfoIcon icon);
         private void _InsertSystemMessage(string msg, InfoIcon icon)
         {
-            InsertImage(icon);
+            //Mono 的 RichTextBox 不显示图片，且在没有窗口的文本框里粘贴剪贴板会出错
+            if (SharedFunction.IsRunOnWindows())
+            {
+                InsertImage(icon);
+            }
             InsertText(" " + DateTime.Now.ToLongTimeString(), this.Font, Color.Black);
             InsertText(msg, this.Font, Color.Black, 20);
         }
