@@ -35,7 +35,8 @@ namespace FileSend.Tests
             }
         }
 
-        // J9: the peer accepts video, frames and sound travel over TCP and are shown and played; hanging up ends both
+        // J9: the peer accepts video, frames and sound travel over TCP and are shown and played; hanging up ends both,
+        // and so does closing the chat window
         [Fact]
         public void VideoAndAudioChatReachThePeerUntilHangUp()
         {
@@ -74,7 +75,16 @@ namespace FileSend.Tests
             Pump(500);
             Assert.Equal(length, new FileInfo(played).Length);
             Assert.True(((ToolStrip)chat.Controls.Find("tsMain", true)[0]).Items["btnVideo"].Enabled);
-            chat.Dispose();
+
+            // closing the chat window during an audio call ends it
+            Click(chat, "btnAudio_Click");
+            chat.PushAudio(true);
+            Pump(1000);
+            Assert.NotEqual(length, new FileInfo(played).Length);
+            chat.Close();
+            length = new FileInfo(played).Length;
+            Pump(500);
+            Assert.Equal(length, new FileInfo(played).Length);
             File.Delete(played);
         }
 

@@ -481,6 +481,8 @@ namespace FileSend.Forms
         {
             EndVideo();
             faForm.UdpSendData(SharedFunction.XmlToByte("Video|DisConnect"), faUserNode.IP);
+            EndAudio();
+            faForm.UdpSendData(SharedFunction.XmlToByte("Audio|DisConnect"), faUserNode.IP);
             foreach (ListViewItem lvi in lvRevFile.Items)
             {
                 RevFileThread revFileThread = (RevFileThread)lvi.Tag;
@@ -969,8 +971,15 @@ namespace FileSend.Forms
         }
         public void PushVideo(VideoData newVD)
         {
-            Graphics g = pbUserIcon.CreateGraphics();
-            g.DrawImage(newVD.srcImage, 0, 0);
+            if (InvokeRequired)
+            {
+                this.Invoke(new Action<VideoData>(PushVideo), newVD);
+                return;
+            }
+            using (Graphics g = pbUserIcon.CreateGraphics())
+            {
+                g.DrawImage(newVD.srcImage, 0, 0);
+            }
         }
         #endregion
         #region 语音聊天

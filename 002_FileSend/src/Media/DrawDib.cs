@@ -33,6 +33,12 @@ namespace FileSend.Media
         /// </summary>
         public bool Draw(byte[] data)
         {
+            // 在控件自己的线程上画: 几个线程同时在窗口上画，libgdiplus 在 X 上会死锁
+            if (control.InvokeRequired)
+            {
+                control.BeginInvoke(new Func<byte[], bool>(Draw), data);
+                return true;
+            }
             using (Graphics g = control.CreateGraphics())
             {
                 return Draw(data, g);
