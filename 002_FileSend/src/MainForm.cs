@@ -1640,6 +1640,7 @@ namespace FileSend
                 }
                 foreach (UserNode tmpUN in htOnlineUsersList.Values)
                 {
+                    SendToPeople(SelfIPInfo.UDPType.HeartBeat, tmpUN.IP);
                     if ((DateTime.Now - tmpUN.LastHeartBeatTime).TotalSeconds >= 20)
                     {
                         tmpDelList.Add(tmpUN);

@@ -2,6 +2,7 @@ using System;
 using System.Diagnostics;
 using System.Drawing;
 using System.IO;
+using System.Linq;
 using System.Net;
 using System.Net.Sockets;
 using System.Reflection;
@@ -67,14 +68,19 @@ namespace FileSend.Tests
         /// <summary>The program as its own online contact, as the list would hold it.</summary>
         private static UserNode SelfPeer(MainForm main)
         {
-            UserNode self = new UserNode(main);
-            self.UID = main.MainSetting.UID;
-            self.UserName = "自己";
-            self.IP = IPAddress.Loopback;
-            self.TcpPort = TcpPort(main);
-            main.htOnlineUsersList.Add(self.UID, self);
-            main.AddItemToList(self);
-            return self;
+            return ListedPeer(main, main.MainSetting.UID, "自己", IPAddress.Loopback, TcpPort(main));
+        }
+
+        private static UserNode ListedPeer(MainForm main, string uid, string name, IPAddress ip, int tcpPort)
+        {
+            UserNode peer = new UserNode(main);
+            peer.UID = uid;
+            peer.UserName = name;
+            peer.IP = ip;
+            peer.TcpPort = tcpPort;
+            main.htOnlineUsersList.Add(peer.UID, peer);
+            main.AddItemToList(peer);
+            return peer;
         }
 
         private static void Udp(MainForm main, string uid, SelfIPInfo.UDPType type, int tcpPort)
@@ -182,6 +188,47 @@ namespace FileSend.Tests
             Udp(main, info.UID, SelfIPInfo.UDPType.Offline, peerPort);
             Assert.False(main.htOnlineUsersList.ContainsKey(info.UID));
             Assert.False(users.Items.ContainsKey(info.UID));
+        }
+
+        // J2: the heartbeat thread sends to each listed peer by its address (no broadcast needed), so a peer
+        // that answers what is addressed to it stays listed, while a silent one drops out after 20 s
+        [Fact]
+        public void PeerAnsweringTheAddressedHeartBeatStaysListed()
+        {
+            MainForm main = NewMain();
+            UserNode answering = ListedPeer(main, "PEER00000000000A", "甲", IPAddress.Parse("127.0.0.2"), 1);
+            UserNode silent = ListedPeer(main, "PEER00000000000B", "乙", IPAddress.Parse("127.0.0.3"), 1);
+            answering.LastHeartBeatTime = silent.LastHeartBeatTime = DateTime.Now.AddSeconds(-2);
+            // what reaches the peer's address, read off the wire (the UDP port may be held by another MainForm)
+            Socket wire = new Socket(AddressFamily.InterNetwork, SocketType.Raw, ProtocolType.Udp);
+            wire.Bind(new IPEndPoint(IPAddress.Any, 0));
+            new Thread(delegate()
+            {
+                byte[] packet = new byte[65536];
+                object info;
+                try
+                {
+                    for (int n; (n = wire.Receive(packet)) > 0; )
+                    {
+                        int data = (packet[0] & 15) * 4 + 8;
+                        if (new IPAddress(new byte[] { packet[16], packet[17], packet[18], packet[19] }).Equals(answering.IP)
+                            && SharedFunction.XmlTryParse(packet.Skip(data).Take(n - data).ToArray(), typeof(SelfIPInfo), true, out info)
+                            && ((SelfIPInfo)info).Type == SelfIPInfo.UDPType.HeartBeat)
+                            Udp(main, answering.UID, SelfIPInfo.UDPType.HeartBeat, 1);
+                    }
+                }
+                catch (SocketException) { }
+            }) { IsBackground = true }.Start();
+            // a listener of its own, which the heartbeat thread restarts after it dropped a peer
+            main.UDPListener = new UdpClient(new IPEndPoint(IPAddress.Loopback, 0));
+            Thread heart = new Thread(delegate() { Call(main, "HeartBeatThread"); }) { IsBackground = true };
+            heart.Start();
+
+            PumpUntil(() => false, 21000);
+            heart.Abort();
+            wire.Close();
+            Assert.True(main.htOnlineUsersList.ContainsKey(answering.UID));
+            Assert.False(main.htOnlineUsersList.ContainsKey(silent.UID));
         }
 
         // J3: a message goes over TCP into the contact's chat window, and the typing status arrives
