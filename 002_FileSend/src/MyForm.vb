@@ -11,6 +11,8 @@ Public Class MyForm
     Inherits FileSend.MyControls.MyForm
 
     Private Declare Function _ReleaseDC Lib "user32" Alias "ReleaseDC" (ByVal hWnd As IntPtr, ByVal hDC As IntPtr) As Integer
+    'libgdiplus 的 Graphics.GetHdc 给出的 hdc 就是该 Graphics 本身
+    Private Declare Function GdipReleaseDC Lib "gdiplus" (ByVal graphics As IntPtr, ByVal hDC As IntPtr) As Integer
 
     ''' <summary>
     ''' Skin file content: a gzip of the BinaryFormatter image of this class.
@@ -64,7 +66,7 @@ Public Class MyForm
     End Sub
 
     Protected Shared Function ReleaseDC(ByVal hWnd As IntPtr, ByVal hDC As IntPtr) As Integer
-        If Not frmMain.IsRunOnWindows Then Return 0
+        If Not frmMain.IsRunOnWindows Then Return If(GdipReleaseDC(hDC, hDC) = 0, 1, 0)
         Return _ReleaseDC(hWnd, hDC)
     End Function
 End Class

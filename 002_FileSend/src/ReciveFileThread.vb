@@ -123,7 +123,7 @@ Partial Public Class ReciveFileThread
 
                             End SyncLock
                             If Not remoteTcpClient.Client.Connected Then
-                                Throw New Exception("连接中断")
+                                Exit Do
                             End If
                             Thread.Sleep(100)
                         Loop
@@ -133,7 +133,7 @@ Partial Public Class ReciveFileThread
                     Else
                         If Not remoteTcpClient.Connected Then
                             IsPause = False
-                            Throw New Exception("连接中断")
+                            Exit Do
                         End If
                         Thread.Sleep(100)
                     End If
