@@ -97,7 +97,7 @@ Partial Public Class SendFileThread
             Select Case trdSend.ThreadState
                 Case Threading.ThreadState.Running, Threading.ThreadState.WaitSleepJoin
                     If IsSupport断点续传 AndAlso htActiveSockets.ContainsKey(threadName) Then
-                        If Me.IsChecking断点 Then newListViewItem.SubItems(2).Text = "检查断点" Else newListViewItem.SubItems(2).Text = "上传中"
+                        If Me.IsChecking断点 Then newListViewItem.SubItems(2).Text = "检查断点" Else newListViewItem.SubItems(2).Text = If(newListViewItem.ForeColor = FileSysNode.InfoColor.WaitColor, "暂停", "上传中")
                     End If
                 Case Else
                     frmMain.PushDebugMessage("trdSend.ThreadState:" & trdSend.ThreadState.ToString)
@@ -161,6 +161,10 @@ Partial Public Class SendFileThread
             TransLength = myFileStream.Read(FileBuffer, 0, 1000)
             SendStream.Write(FileBuffer, 0, TransLength)
             cPosition += TransLength
+            '暂停(等待色)时停在这里, 直到继续或停止(关闭连接)
+            Do While sForm IsNot Nothing AndAlso newListViewItem.ForeColor = FileSysNode.InfoColor.WaitColor AndAlso CType(htSockets(threadName), Socket).Connected
+                Threading.Thread.Sleep(100)
+            Loop
         Loop While TransLength = 1000
         frmMain.PushDebugMessage(String.Format("文件 {0} 发送完毕,大小:{1}", cFileNode.RelativeName, FileSysNode.FileSystem.getFileLengthLevel(cFileNode.Length, 2)))
         myFileStream.Close()

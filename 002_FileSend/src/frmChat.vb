@@ -111,6 +111,8 @@ Partial Public Class frmChat
         htSendProgressBars = New Hashtable
         htRevProgressBars = New Hashtable
         InitializeComponent()
+        rtbSend.AllowDrop = True
+        rtbRecive.AllowDrop = True
         faForm = fatherForm
         remoteIPEndPoint = remoteEP
         remoteName = userName
@@ -354,7 +356,7 @@ Partial Public Class frmChat
         If Me.Text <> title Then Me.Text = title
     End Sub
 
-    Private Sub SendFontChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbFontName.SelectedIndexChanged, cbFontSize.SelectedIndexChanged, btnBold.Click, btnItalic.Click, btnUnderline.Click
+    Private Sub SendFontChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbFontName.SelectedIndexChanged, cbFontSize.SelectedIndexChanged, btnBold.CheckedChanged, btnItalic.CheckedChanged, btnUnderline.CheckedChanged
         If cbFontName.SelectedItem Is Nothing OrElse cbFontSize.SelectedItem Is Nothing Then Exit Sub
         Dim style As FontStyle = FontStyle.Regular
         If btnBold.Checked Then style = style Or FontStyle.Bold
@@ -464,6 +466,50 @@ Partial Public Class frmChat
 
     Private Sub 另存为RevToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles 另存为RevToolStripMenuItem.Click
         SaveRichText(rtbRecive)
+    End Sub
+
+    Private Sub cmsSendText_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles cmsSendText.Opening
+        剪切ToolStripMenuItem.Enabled = rtbSend.SelectionLength > 0
+        复制CToolStripMenuItem.Enabled = rtbSend.SelectionLength > 0
+        粘贴PToolStripMenuItem.Enabled = Clipboard.ContainsText() OrElse Clipboard.ContainsImage()
+        另存为SendToolStripMenuItem.Enabled = rtbSend.TextLength > 0
+    End Sub
+
+    Private Sub cmsRevText_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles cmsRevText.Opening
+        复制CToolStripMenuItem1.Enabled = rtbRecive.SelectionLength > 0
+        另存为RevToolStripMenuItem.Enabled = rtbRecive.TextLength > 0
+    End Sub
+
+    ''' <summary>
+    ''' 聊天记录只可选择与复制
+    ''' </summary>
+    Private Sub rtbRecive_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles rtbRecive.KeyDown
+        Select Case e.KeyCode
+            Case Keys.Left, Keys.Right, Keys.Up, Keys.Down, Keys.Home, Keys.End, Keys.PageUp, Keys.PageDown, Keys.ShiftKey, Keys.ControlKey
+            Case Keys.A, Keys.C, Keys.Insert
+                e.SuppressKeyPress = Not e.Control
+            Case Else
+                e.SuppressKeyPress = True
+        End Select
+    End Sub
+
+    Private Sub rtbRecive_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkClickedEventArgs) Handles rtbRecive.LinkClicked
+        If frmMain.IsRunOnWindows Then
+            Process.Start(e.LinkText)
+        Else
+            Process.Start("xdg-open", e.LinkText)
+        End If
+    End Sub
+
+    Private Sub tcChat_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tcChat.SelectedIndexChanged
+        If tcChat.SelectedTab Is tpChat Then rtbSend.Focus()
+    End Sub
+
+    ''' <summary>
+    ''' 远程协助: 用 Windows 远程协助向对方提供帮助
+    ''' </summary>
+    Private Sub btnRemoteHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRemoteHelp.Click
+        If frmMain.IsRunOnWindows Then Process.Start("msra.exe", "/offerRA " & remoteIPEndPoint.Address.ToString)
     End Sub
 #End Region
 
@@ -579,7 +625,7 @@ Partial Public Class frmChat
         If fbd.ShowDialog = Windows.Forms.DialogResult.OK Then SendFiles(New String() {fbd.SelectedPath})
     End Sub
 
-    Private Sub frmChat_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragEnter
+    Private Sub frmChat_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragEnter, rtbSend.DragEnter, rtbRecive.DragEnter
         If e.Data.GetDataPresent(DataFormats.FileDrop) Then
             e.Effect = DragDropEffects.All
         Else
@@ -587,7 +633,7 @@ Partial Public Class frmChat
         End If
     End Sub
 
-    Private Sub frmChat_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
+    Private Sub frmChat_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop, rtbSend.DragDrop, rtbRecive.DragDrop
         SendFiles(CType(e.Data.GetData(DataFormats.FileDrop, False), String()))
     End Sub
 
@@ -652,10 +698,37 @@ Partial Public Class frmChat
     End Sub
 
     Private Sub lvSendFiles_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles lvSendFiles.SelectedIndexChanged
+        btnPlaySend.Enabled = False
+        btnPauseSend.Enabled = False
         btnStopSend.Enabled = False
         For Each lvi As ListViewItem In lvSendFiles.SelectedItems
             If htSendFileSockets.ContainsKey(lvi.Name) Then btnStopSend.Enabled = True
+            If lvi.SubItems(2).Text = "暂停" Then btnPlaySend.Enabled = True
+            If lvi.SubItems(2).Text = "上传中" Then btnPauseSend.Enabled = True
         Next
+    End Sub
+
+    ''' <summary>
+    ''' 暂停的项(等待色)使发送线程停在写数据的循环中, 直到继续或停止
+    ''' </summary>
+    Private Sub btnPlaySend_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPlaySend.Click, lvSendFiles.MouseDoubleClick
+        For Each lvi As ListViewItem In lvSendFiles.SelectedItems
+            If lvi.SubItems(2).Text = "暂停" Then
+                lvi.ForeColor = FileSysNode.InfoColor.AcceptColor
+                lvi.SubItems(2).Text = "上传中"
+            End If
+        Next
+        lvSendFiles_SelectedIndexChanged(sender, e)
+    End Sub
+
+    Private Sub btnPauseSend_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPauseSend.Click
+        For Each lvi As ListViewItem In lvSendFiles.SelectedItems
+            If lvi.SubItems(2).Text = "上传中" Then
+                lvi.ForeColor = FileSysNode.InfoColor.WaitColor
+                lvi.SubItems(2).Text = "暂停"
+            End If
+        Next
+        lvSendFiles_SelectedIndexChanged(sender, e)
     End Sub
 
     Private Sub btnStopSend_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStopSend.Click
@@ -746,6 +819,11 @@ Partial Public Class frmChat
             cbSaveDir.Text = fbd.SelectedPath
             faForm.DefaultSavePath = fbd.SelectedPath
         End If
+    End Sub
+
+    Private Sub cbSaveDir_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbSaveDir.Validated
+        If Not cbSaveDir.Items.Contains(cbSaveDir.Text) Then cbSaveDir.Items.Insert(0, cbSaveDir.Text)
+        faForm.DefaultSavePath = cbSaveDir.Text
     End Sub
 
     Private Sub cbSaveDir_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbSaveDir.SelectedIndexChanged

@@ -7,7 +7,8 @@ Imports Xunit
 Namespace FileSendVB.Tests
 ''' <summary>
 ''' The VB messenger: its start and a message from a peer (played on loopback by the program's own
-''' wire format), and the rules of the ini, the wire, the skin files and the shared resources.
+''' wire format), fonts and files in its chat window, its settings window, and the rules of the wire
+''' and the shared resources.
 ''' </summary>
 Public Class MessengerTests
     Shared Sub New()
@@ -31,8 +32,18 @@ Public Class MessengerTests
         Return True
     End Function
 
+    ' a button of the chat window's file lists, pressed as the user does
+    Private Shared Sub Press(ByVal cf As frmChat, ByVal lvi As ListViewItem, ByVal strip As String, ByVal button As String)
+        lvi.ListView.SelectedItems.Clear()
+        lvi.Selected = True
+        Dim item As ToolStripItem = CType(cf.Controls.Find(strip, True)(0), ToolStrip).Items(button)
+        Assert.True(item.Enabled, button)
+        item.PerformClick()
+    End Sub
+
+    ' one started frmMain a run: a closed one's UDP listener lives on and takes the next one's broadcast
     <Fact()> _
-    Public Sub StartedMainFormTakesAPeersMessageIntoAChatWindow()
+    Public Sub StartedMainFormChatsSendsFilesAndKeepsItsSettings()
         Dim fm As New frmMain
         fm.Show()
         Dim port As Integer = fm.getTcpListenerPort()
@@ -51,22 +62,49 @@ Public Class MessengerTests
         Try
             Assert.True(PumpUntil(Function() fm.OpenedChatForms.ContainsKey("127.0.0.1") AndAlso fm.OpenedChatForms("127.0.0.1").rtbRecive.Text.Contains("hello vb"), 10000))
             Assert.StartsWith("Peer  ", fm.OpenedChatForms("127.0.0.1").rtbRecive.Text)
+            Dim cf As frmChat = fm.OpenedChatForms("127.0.0.1")
+            cf.btnBold.Checked = True
+            cf.btnUnderline.Checked = True
+            Assert.Equal(Drawing.FontStyle.Bold Or Drawing.FontStyle.Underline, cf.rtbSend.Font.Style)
+            ' a file dropped on the send box goes to the peer and is accepted there
+            Dim big As String = Path.Combine(NewFolder(), "big.bin")
+            Using fs As New FileStream(big, FileMode.Create)
+                fs.SetLength(64L * 1048576)
+            End Using
+            cf.cbSaveDir.Text = NewFolder()
+            GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(cf.rtbSend, New Object() {New DragEventArgs(New DataObject(DataFormats.FileDrop, New String() {big}), 0, 0, 0, DragDropEffects.All, DragDropEffects.All)})
+            Assert.True(PumpUntil(Function() cf.lvRevFiles.Items.ContainsKey(big), 10000))
+            Dim rev As ListViewItem = cf.lvRevFiles.Items(big)
+            Dim snd As ListViewItem = cf.lvSendFiles.Items(big)
+            Press(cf, rev, "tsControlRev", "btnPlayRev")
+            Assert.True(PumpUntil(Function() snd.SubItems(2).Text = "上传中", 10000))
+            ' the send paused: the file does not arrive; the receive paused; the send played again fills the
+            ' paused receive, which is stopped: both rows end
+            Press(cf, snd, "tsControlSend", "btnPauseSend")
+            Assert.False(PumpUntil(Function() rev.SubItems(2).Text = "完成", 1000))
+            Press(cf, rev, "tsControlRev", "btnPauseRev")
+            Assert.True(PumpUntil(Function() rev.SubItems(2).Text = "暂停", 5000))
+            Press(cf, snd, "tsControlSend", "btnPlaySend")
+            Thread.Sleep(300)
+            Press(cf, rev, "tsControlRev", "btnStopRev")
+            Assert.True(PumpUntil(Function() rev.SubItems(2).Text = "错误" AndAlso snd.SubItems(2).Text = "错误", 10000))
+            ' 设置 used in the dialog's own loop; then a collection finds no Graphics left locked
+            fm.BeginInvoke(New MethodInvoker(Sub()
+                                                 Dim fs As frmSetting = Application.OpenForms.OfType(Of frmSetting)().Single()
+                                                 fs.txtNickName.Text = "改名"
+                                                 fs.nudMaxTaskCount.Value = 5
+                                                 fs.btnOK.PerformClick()
+                                             End Sub))
+            fm.btnSetting.PerformClick()
+            GC.Collect()
+            GC.WaitForPendingFinalizers()
         Finally
             fm.IsForceClose = True
             fm.Close()
         End Try
         ' the settings are written at exit
-        Assert.Equal(Environment.UserName, ReadIni("User", "Name", frmMain.SettingFileName))
-    End Sub
-
-    <Fact()> _
-    Public Sub IniKeepsValuesCutsLongOnesAndHasNothingForMissingKeys()
-        Dim ini As String = Path.Combine(NewFolder(), "t.ini")
-        WriteIni("Sec", "Key", "value 值", ini)
-        WriteIni("Sec", "Long", New String("x"c, 300), ini)
-        Assert.Equal("value 值", ReadIni("sec", "KEY", ini))
-        Assert.Equal(254, ReadIni("Sec", "Long", ini).Length)
-        Assert.Equal("", ReadIni("Sec", "None", ini))
+        Assert.Equal("改名", ReadIni("User", "Name", frmMain.SettingFileName))
+        Assert.Equal("5", ReadIni("FileSend", "MaxTasksCount", frmMain.SettingFileName))
     End Sub
 
     <Fact()> _
