@@ -1008,9 +1008,9 @@ namespace FileSend
                 if (NewHeadImage != null
                     && Math.Abs(int.Parse(SharedFunction.GetImageHash(MainSetting.UserImage)) - int.Parse(SharedFunction.GetImageHash(NewHeadImage))) > 100)
                 {
-                    BroadcastSelfHeadIcon();
                     MainSetting.UserImage = NewHeadImage;
                     pbUserHead.Image = NewHeadImage;
+                    BroadcastSelfHeadIcon();
                 }
             }
             catch
