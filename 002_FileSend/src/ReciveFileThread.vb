@@ -541,7 +541,7 @@ Partial Public Class ReciveFileThread
 
             reciveStream.Close()
             If Not RevProgressBar Is Nothing Then
-                If Not sForm.IsDisposed Then sForm.Invoke(New frmChat.AddMyProcessBarDelegate(AddressOf sForm.lvRevFiles.Controls.Remove), RevProgressBar)
+                If sForm.IsHandleCreated Then sForm.Invoke(New frmChat.AddMyProcessBarDelegate(AddressOf sForm.lvRevFiles.Controls.Remove), RevProgressBar)
                 RevProgressBar.Dispose()
                 sForm.htRevProgressBars.Remove(threadName)
             End If
@@ -568,7 +568,7 @@ Partial Public Class ReciveFileThread
         If sForm IsNot Nothing Then
             sForm.PushResult(msg, msgColor)
         Else
-            fsrForm.Invoke(New frmFileSR.PushResultDelegate(AddressOf fsrForm.PushResult), msg, msgColor)
+            If fsrForm.IsHandleCreated Then fsrForm.Invoke(New frmFileSR.PushResultDelegate(AddressOf fsrForm.PushResult), msg, msgColor)
         End If
     End Sub
 

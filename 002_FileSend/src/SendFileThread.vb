@@ -270,7 +270,7 @@ Partial Public Class SendFileThread
                     End SyncLock
                 End If
                 If Not SendProgressBar Is Nothing Then
-                    If Not sForm.IsDisposed Then sForm.Invoke(New frmChat.AddMyProcessBarDelegate(AddressOf sForm.lvSendFiles.Controls.Remove), SendProgressBar)
+                    If sForm.IsHandleCreated Then sForm.Invoke(New frmChat.AddMyProcessBarDelegate(AddressOf sForm.lvSendFiles.Controls.Remove), SendProgressBar)
                     SendProgressBar.Dispose()
                     sForm.htSendProgressBars.Remove(threadName)
                 End If
@@ -304,7 +304,7 @@ Partial Public Class SendFileThread
         If sForm IsNot Nothing Then
             sForm.PushResult(msg, msgColor)
         ElseIf fsrForm IsNot Nothing Then
-            fsrForm.Invoke(New frmFileSR.PushResultDelegate(AddressOf fsrForm.PushResult), msg, msgColor)
+            If fsrForm.IsHandleCreated Then fsrForm.Invoke(New frmFileSR.PushResultDelegate(AddressOf fsrForm.PushResult), msg, msgColor)
         Else
             frmMain.PushDebugMessage(msg)
         End If

@@ -518,6 +518,7 @@ Partial Public Class frmChat
     ''' 日志页: 红色为错误, 其他为信息. 可在其他线程中调用.
     ''' </summary>
     Public Sub PushResult(ByVal msg As String, ByVal msgColor As Color)
+        If Not Me.IsHandleCreated Then Exit Sub
         If Me.InvokeRequired Then
             Me.Invoke(New PushResultDelegate(AddressOf PushResult), msg, msgColor)
             Exit Sub
@@ -641,7 +642,7 @@ Partial Public Class frmChat
     ''' 进度条盖在各项的第四列上; 列表滚动、改变列宽或重新排列后重新放置
     ''' </summary>
     Public Sub ResetPBPosition(ByVal lv As ListView, ByVal htBars As Hashtable)
-        If lv.IsDisposed Then Exit Sub
+        If lv.IsDisposed OrElse lv.InvokeRequired AndAlso Not lv.IsHandleCreated Then Exit Sub
         If lv.InvokeRequired Then
             lv.Invoke(New ResetPBPositionDelegate(AddressOf ResetPBPosition), lv, htBars)
             Exit Sub

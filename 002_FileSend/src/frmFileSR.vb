@@ -182,6 +182,7 @@ Public Class frmFileSR
     ''' </summary>
     ''' <param name="msg">信息</param>
     Public Sub PushResult(ByVal msg As String, ByVal msgColor As Color)
+        If Not Me.IsHandleCreated Then Exit Sub
         Dim nlvi As ListViewItem = lvResult.Items.Add(msg)
         nlvi.ForeColor = msgColor
         nlvi.EnsureVisible()

@@ -32,6 +32,11 @@ Public Class MessengerTests
         Return True
     End Function
 
+    ' a file dropped on a control, as the user drops it
+    Private Shared Sub DropFile(ByVal target As Control, ByVal fileName As String)
+        GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, New Object() {New DragEventArgs(New DataObject(DataFormats.FileDrop, New String() {fileName}), 0, 0, 0, DragDropEffects.All, DragDropEffects.All)})
+    End Sub
+
     ' a button of the chat window's file lists, pressed as the user does
     Private Shared Sub Press(ByVal cf As frmChat, ByVal lvi As ListViewItem, ByVal strip As String, ByVal button As String)
         lvi.ListView.SelectedItems.Clear()
@@ -72,7 +77,7 @@ Public Class MessengerTests
                 fs.SetLength(64L * 1048576)
             End Using
             cf.cbSaveDir.Text = NewFolder()
-            GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(cf.rtbSend, New Object() {New DragEventArgs(New DataObject(DataFormats.FileDrop, New String() {big}), 0, 0, 0, DragDropEffects.All, DragDropEffects.All)})
+            DropFile(cf.rtbSend, big)
             Assert.True(PumpUntil(Function() cf.lvRevFiles.Items.ContainsKey(big), 10000))
             Dim rev As ListViewItem = cf.lvRevFiles.Items(big)
             Dim snd As ListViewItem = cf.lvSendFiles.Items(big)
@@ -88,6 +93,27 @@ Public Class MessengerTests
             Thread.Sleep(300)
             Press(cf, rev, "tsControlRev", "btnStopRev")
             Assert.True(PumpUntil(Function() rev.SubItems(2).Text = "错误" AndAlso snd.SubItems(2).Text = "错误", 10000))
+            ' the chat window closed during a transfer ends it quietly; a new window then sends a file whole
+            Dim big2 As String = Path.Combine(NewFolder(), "big2.bin")
+            File.Copy(big, big2)
+            DropFile(cf.rtbSend, big2)
+            Assert.True(PumpUntil(Function() cf.lvRevFiles.Items.ContainsKey(big2), 10000))
+            Press(cf, cf.lvRevFiles.Items(big2), "tsControlRev", "btnPlayRev")
+            Assert.True(PumpUntil(Function() cf.lvSendFiles.Items(big2).SubItems(2).Text = "上传中", 10000))
+            Press(cf, cf.lvSendFiles.Items(big2), "tsControlSend", "btnPauseSend")
+            fm.BeginInvoke(New MethodInvoker(Sub() Application.OpenForms.OfType(Of Form)().Single(Function(f) f.Text = "确认关闭").DialogResult = DialogResult.Yes))
+            cf.Close()
+            Assert.True(cf.IsDisposed)
+            PumpUntil(Function() False, 2000)
+            Dim small As String = Path.Combine(NewFolder(), "small.bin")
+            File.WriteAllBytes(small, Guid.NewGuid().ToByteArray())
+            cf = fm.ShowChatForm("127.0.0.1", True)
+            cf.cbSaveDir.Text = NewFolder()
+            DropFile(cf.rtbSend, small)
+            Assert.True(PumpUntil(Function() cf.lvRevFiles.Items.ContainsKey(small), 10000))
+            Press(cf, cf.lvRevFiles.Items(small), "tsControlRev", "btnPlayRev")
+            Assert.True(PumpUntil(Function() File.Exists(Path.Combine(cf.cbSaveDir.Text, "small.bin")), 10000))
+            Assert.Equal(File.ReadAllBytes(small), File.ReadAllBytes(Path.Combine(cf.cbSaveDir.Text, "small.bin")))
             ' 设置 used in the dialog's own loop; then a collection finds no Graphics left locked
             fm.BeginInvoke(New MethodInvoker(Sub()
                                                  Dim fs As frmSetting = Application.OpenForms.OfType(Of frmSetting)().Single()
