@@ -343,6 +343,7 @@ namespace FileSendUpdate
                         fileStream.Close();
                     File.Delete(tempFilePath);
                 }
+                httpResponse.Close();
                 throw ex;
             }
 
@@ -366,7 +367,7 @@ namespace FileSendUpdate
             {
                 do
                 {
-                    if (TotalLength - fileStream.Position < bufferSize)
+                    if (TotalLength > 0 && TotalLength - fileStream.Position < bufferSize)
                     {
                         //这样子做是必要的，因为数据流头尾都可能有多余的0字符
                         getLength = revStream.Read(buff, 0, Convert.ToInt32(TotalLength - fileStream.Position));
@@ -375,13 +376,17 @@ namespace FileSendUpdate
                     {
                         getLength = revStream.Read(buff, 0, buff.Length);
                     }
+                    if (getLength == 0 && TotalLength > 0)
+                    {
+                        throw new EndOfStreamException("连接已断开，文件未接收完整。");
+                    }
 
 
                     fileStream.Write(buff, 0, getLength);
                     CurrentLength += getLength;
 
                     DisplayCurrentPercent(fileName, CurrentLength, TotalLength);
-                } while (fileStream.Position < TotalLength);
+                } while (fileStream.Position < TotalLength || (TotalLength < 0 && getLength > 0));//长度未知(-1)时读到流结束
             }
             fileStream.Flush();
             fileStream.Close();
@@ -397,13 +402,19 @@ namespace FileSendUpdate
                 FileStream dFileStream = new FileStream(dFileName, FileMode.Open, FileAccess.Write);
                 dFileStream.SetLength(0);
                 FileStream sFileStream = new FileStream(sFileName, FileMode.Open, FileAccess.Read);
-                do
+                try
                 {
-                    getLength = sFileStream.Read(buff, 0, bufferSize);
-                    dFileStream.Write(buff, 0, getLength);
-                } while (sFileStream.Position != sFileStream.Length);
-                dFileStream.Close();
-                sFileStream.Close();
+                    do
+                    {
+                        getLength = sFileStream.Read(buff, 0, bufferSize);
+                        dFileStream.Write(buff, 0, getLength);
+                    } while (sFileStream.Position != sFileStream.Length);
+                }
+                finally
+                {
+                    dFileStream.Close();
+                    sFileStream.Close();
+                }
                 File.Delete(sFileName);
             }
             else
@@ -429,9 +440,12 @@ namespace FileSendUpdate
             return combined;
         }
 
+        private bool isRevFileRead;//当前文件的数据是否已从流中读完
+
         private void RevFile(string newFileName, FileNode revFileNode, NetworkStream reciveStream)
         {
             FileStream fileStream=null;
+            isRevFileRead = false;
             if (!SharedFunction.CreateMultiFolder(Path.GetDirectoryName(newFileName)))
             {
                 throw new DirectoryNotFoundException("创建多级目录失败！");
@@ -439,6 +453,7 @@ namespace FileSendUpdate
             string tempFilePath=Path.GetTempFileName();
             fileStream = new FileStream(tempFilePath, FileMode.Create, FileAccess.Write, FileShare.Write);
             GetFileFromStream(fileStream, reciveStream, revFileNode.RelativeName, revFileNode.Length);
+            isRevFileRead = true;
             ReplaceFile(tempFilePath, newFileName);
         }
 
@@ -634,7 +649,8 @@ namespace FileSendUpdate
                     }
                     catch(Exception ex)
                     {
-                        if ((int)revFileNode.StartPosition == (int)FileTypeEnum.CheckWrite)
+                        //接收中途出错时流中还留有该文件未读的数据,不能接着接收后面的文件
+                        if ((int)revFileNode.StartPosition == (int)FileTypeEnum.CheckWrite && isRevFileRead)
                         {
                             continue;
                         }

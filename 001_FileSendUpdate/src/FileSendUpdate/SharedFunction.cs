@@ -5,6 +5,7 @@ using System.Net.Sockets;
 using System.Collections.Generic;//面向任意数据结构的接口 List接口
 using System.Xml;
 using System.Xml.Serialization;
+using System.Runtime.Serialization;
 using System.Runtime.Serialization.Formatters.Binary;
 using System.Security.Cryptography;//实现加密
 using System.IO.Compression;///System.IO.Compression命名空间提供了压缩和解压缩的功能
@@ -135,10 +136,10 @@ namespace FileSendUpdate
                    } while (bytesRead == bufferSize);
                }
             }
-           catch
+           finally
            {
+               fsSend.Close();
             }
-           fsSend.Close();
        }
 
        /// <summary>
@@ -178,6 +179,10 @@ namespace FileSendUpdate
                        else
                        {
                            bytesRead = reciveStream.Read(buffer, 0, buffer.Length);
+                       }
+                       if (bytesRead == 0)
+                       {
+                           throw new EndOfStreamException("连接已断开，文件未接收完整。");
                        }
                        fsRecive.Write(buffer, 0, bytesRead);
                    } while (fsRecive.Position < fileLength);
@@ -289,7 +294,7 @@ namespace FileSendUpdate
                    count = zipStream.Read(decompressedBytes, 0, decompressedBytes.Length);
                    desStream.Write(decompressedBytes, 0, count);
 
-               } while (count == decompressedBytes.Length);
+               } while (count > 0);
            }
            catch (Exception e)
            {
@@ -353,11 +358,25 @@ namespace FileSendUpdate
            try
            {
                BinaryFormatter formatter = new BinaryFormatter();
+               formatter.Binder = new NetworkBinder();
                ms.Position = 0;
                System.Object o = formatter.Deserialize(ms);
                return o;
            }
            catch { return null; }
+       }
+
+       //从网络接收的对象只有字符串(文件列表的XML),其他类型一律不予构造
+       class NetworkBinder : SerializationBinder
+       {
+           public override Type BindToType(string assemblyName, string typeName)
+           {
+               if (typeName == typeof(string).FullName)
+               {
+                   return typeof(string);
+               }
+               throw new SerializationException("不接收的类型：" + typeName);
+           }
        }
        #endregion
 
@@ -448,6 +467,10 @@ namespace FileSendUpdate
                do
                {
                    bytesRead = revStream.Read(bytes, 0, bufferSize);
+                   if (bytesRead == 0)
+                   {
+                       throw new EndOfStreamException("连接已断开，对象未接收完整。");
+                   }
                    ms.Write(bytes, 0, bytesRead);
                } while (ms.Length < fileLength);
 
