@@ -1379,11 +1379,14 @@ namespace FileSend
 
         private UserNode GetUserNode(IPAddress remoteIP)
         {
-            foreach (UserNode tmpUN in htOnlineUsersList.Values)
+            lock (htOnlineUsersList)
             {
-                if (remoteIP.Equals(tmpUN.IP))
+                foreach (UserNode tmpUN in htOnlineUsersList.Values)
                 {
-                    return tmpUN;
+                    if (remoteIP.Equals(tmpUN.IP))
+                    {
+                        return tmpUN;
+                    }
                 }
             }
             return null;
@@ -1638,12 +1641,15 @@ namespace FileSend
                 {
                     continue;
                 }
-                foreach (UserNode tmpUN in htOnlineUsersList.Values)
+                lock (htOnlineUsersList)
                 {
-                    SendToPeople(SelfIPInfo.UDPType.HeartBeat, tmpUN.IP);
-                    if ((DateTime.Now - tmpUN.LastHeartBeatTime).TotalSeconds >= 20)
+                    foreach (UserNode tmpUN in htOnlineUsersList.Values)
                     {
-                        tmpDelList.Add(tmpUN);
+                        SendToPeople(SelfIPInfo.UDPType.HeartBeat, tmpUN.IP);
+                        if ((DateTime.Now - tmpUN.LastHeartBeatTime).TotalSeconds >= 20)
+                        {
+                            tmpDelList.Add(tmpUN);
+                        }
                     }
                 }
                 foreach (UserNode tmpUN in tmpDelList)
@@ -1793,7 +1799,12 @@ namespace FileSend
         }
         private void BroadcastSelfInfoThread()
         {
-            foreach (UserNode tmpUN in htOnlineUsersList.Values)
+            ArrayList onlineUsers;
+            lock (htOnlineUsersList)
+            {
+                onlineUsers = new ArrayList(htOnlineUsersList.Values);
+            }
+            foreach (UserNode tmpUN in onlineUsers)
             {
                 try
                 {
@@ -1842,7 +1853,12 @@ namespace FileSend
         }
         private void BroadcastSelfHeadIconThread()
         {
-            foreach (UserNode tmpUN in htOnlineUsersList.Values)
+            ArrayList onlineUsers;
+            lock (htOnlineUsersList)
+            {
+                onlineUsers = new ArrayList(htOnlineUsersList.Values);
+            }
+            foreach (UserNode tmpUN in onlineUsers)
             {
                 try
                 {
@@ -2129,7 +2145,10 @@ namespace FileSend
         }
         private void _RemoveItemFromList(UserNode tmpUN)
         {
-            htOnlineUsersList.Remove(tmpUN.UID);
+            lock (htOnlineUsersList)
+            {
+                htOnlineUsersList.Remove(tmpUN.UID);
+            }
             tmpUN.IP = null;
             tmpUN.TcpPort = 0;
             this.AddImageToList(tmpUN.UID, tmpUN.UserBlackImage);

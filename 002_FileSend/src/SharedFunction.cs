@@ -733,9 +733,9 @@ namespace FileSend
         /// <param name="remoteEP">对方终结点</param>
         public static bool TcpSendObject(object obj, IPEndPoint remoteEP, int sendTimeOut)
         {
+            TcpClient sendClient = new TcpClient();
             try
             {
-                TcpClient sendClient = new TcpClient();
                 sendClient.Connect(remoteEP);
                 sendClient.SendTimeout = sendTimeOut;
                 NetworkStream SendStream = sendClient.GetStream();
@@ -744,6 +744,10 @@ namespace FileSend
             catch
             {
                 return false;
+            }
+            finally
+            {
+                sendClient.Close();
             }
         }
 
@@ -825,6 +829,10 @@ namespace FileSend
                 do
                 {
                     iByteRecv = revStream.Read(dataBytes, 0, bufferSize);
+                    if (iByteRecv == 0)
+                    {
+                        throw new IOException("连接断开");
+                    }
                     revOs.Write(dataBytes, 0, iByteRecv);
                 }
                 while (revOs.Length < revLength);
@@ -913,6 +921,10 @@ namespace FileSend
                         else
                         {
                             iBytesRead = reciveStream.Read(readFileBytes, 0, readFileBytes.Length);
+                        }
+                        if (iBytesRead == 0)
+                        {
+                            throw new IOException("连接断开");
                         }
 
                         dFile.Write(readFileBytes, 0, iBytesRead);
@@ -1122,6 +1134,7 @@ namespace FileSend
             try
             {
                 System.Runtime.Serialization.Formatters.Binary.BinaryFormatter f = new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter();
+                f.Binder = new NetworkTypeBinder();
                 MemoryStream ms;
                 ms = new MemoryStream(Convert.FromBase64String(s));
                 return f.Deserialize(ms);
@@ -1196,6 +1209,7 @@ namespace FileSend
             {
                 System.Runtime.Serialization.Formatters.Binary.BinaryFormatter f;
                 f = new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter();
+                f.Binder = new NetworkTypeBinder();
                 ms.Position = 0;
                 return f.Deserialize(ms);
             }
@@ -1203,6 +1217,28 @@ namespace FileSend
             {
                 //null则说明转换失败
                 return null;
+            }
+        }
+
+        /// <summary>
+        /// 网络数据只还原对方实际发送的类型，其它类型一律拒绝（转换失败）
+        /// </summary>
+        private sealed class NetworkTypeBinder : System.Runtime.Serialization.SerializationBinder
+        {
+            private static readonly Type[] allowTypes = {
+                typeof(UserInfoNode), typeof(MessageNode), typeof(FileNode), typeof(FolderNode), typeof(List<FileNode>), typeof(List<FolderNode>),
+                typeof(ChatForm.VideoData), typeof(ChatForm.AudioData), typeof(Threads.ShareScreenThread.ScreenNode),
+                typeof(List<IPEndPoint>), typeof(IPEndPoint), typeof(IPAddress), typeof(AddressFamily), typeof(Version), typeof(FileAttributes),
+                typeof(Bitmap), typeof(Font), typeof(FontStyle), typeof(GraphicsUnit), typeof(Color) };
+
+            public override Type BindToType(string assemblyName, string typeName)
+            {
+                Type t = Type.GetType(typeName + ", " + assemblyName);
+                if (Array.IndexOf(allowTypes, t) < 0)
+                {
+                    throw new System.Runtime.Serialization.SerializationException(typeName);
+                }
+                return t;
             }
         }
 

@@ -62,6 +62,17 @@ namespace FileSend.Tests
             Assert.Equal(new[] { "/save/data", "/save/data/m", "/save/data/z" }, folders.ToArray());
         }
 
+        // What comes from a peer is read back only as a type FileSend sends: another (here a list) comes back as
+        // nothing, whether over TCP or as an avatar string.
+        [Fact]
+        public void OnlyTheTypesPeersSendAreReadFromTheWire()
+        {
+            System.Collections.ArrayList other = new System.Collections.ArrayList { "a" };
+
+            Assert.Null(SharedFunction.ToObject(SharedFunction.ToBytes(other)));
+            Assert.Null(SharedFunction.FromBase64String(SharedFunction.ToBase64String(other)));
+        }
+
         // Resume: the receiver's partial file and the sender's same-length prefix hash alike.
         [Fact]
         public void ResumeHashOfPrefixMatchesThePartialFile()

@@ -231,6 +231,20 @@ namespace FileSend.Tests
             Assert.False(main.htOnlineUsersList.ContainsKey(silent.UID));
         }
 
+        // J3: an object sent to a peer's address goes on a connection of its own, closed once the peer took it
+        [Fact]
+        public void ObjectSentToAnAddressClosesItsConnection()
+        {
+            TcpListener peer = new TcpListener(IPAddress.Loopback, 0);
+            peer.Start();
+            new Thread(delegate() { SharedFunction.TcpSendString((IPEndPoint)peer.LocalEndpoint, "Shake"); }) { IsBackground = true }.Start();
+            NetworkStream ns = peer.AcceptTcpClient().GetStream();
+
+            Assert.Equal("Shake", SharedFunction.TcpRevObject(ns));
+            ns.ReadTimeout = 5000;
+            Assert.Equal(-1, ns.ReadByte());
+        }
+
         // J3: a message goes over TCP into the contact's chat window, and the typing status arrives
         [Fact]
         public void MessageAndTypingStatusReachTheChatWindow()
@@ -311,6 +325,91 @@ namespace FileSend.Tests
             Assert.Equal("a", File.ReadAllText(Path.Combine(save, "src", "a.txt")));
             Assert.Equal(half.Length, rev.BreakPointLength);
             chat.Dispose();
+        }
+
+        // J4: a sender whose connection drops mid-file: the receiver ends the row, says why, and stops updating it
+        [Fact]
+        public void FileWhoseSenderDropsMidWayEndsTheRow()
+        {
+            string dir = NewFolder();
+            string big = Path.Combine(dir, "big.bin");
+            using (FileStream fs = File.Create(big)) fs.SetLength(500L << 20);
+            Directory.CreateDirectory(Path.Combine(dir, "save"));
+            MainForm main = NewMain();
+            UserNode self = SelfPeer(main);
+            self.ShowChatForm(main);
+            ChatForm chat = self.UserChatForm;
+            chat.SaveFolderPath = Path.Combine(dir, "save");
+            ListView revList = Field<ListView>(chat, "lvRevFile");
+            ListView sendList = Field<ListView>(chat, "lvSendFile");
+
+            Call(chat, "SendFile", big);
+            Assert.True(PumpUntil(() => revList.Items.Count == 1, 5000));
+            ListViewItem row = revList.Items[0];
+            Threads.RevFileThread rev = (Threads.RevFileThread)row.Tag;
+            Threads.SendFileThread send = (Threads.SendFileThread)sendList.Items[0].Tag;
+            Call(chat, "btnRevAll_Click", null, EventArgs.Empty);
+            Assert.True(PumpUntil(() => rev.CurrentLength > 0, 10000));
+            Field<TcpClient>(send, "sendTcpClient").Close();
+
+            Assert.True(PumpUntil(() => revList.Items.Count == 0, 10000));
+            row.SubItems[1].Text = "";
+            PumpUntil(() => false, 2500);
+            Assert.Equal("", row.SubItems[1].Text);
+            Assert.Contains("接收文件“big.bin”(500.00 MB)时出错", Field<RichTextBox>(chat, "rtbRecive").Text);
+            chat.Dispose();
+        }
+
+        // J4: a file that cannot be created in the save folder (a folder holds its name): the receiver says so,
+        // and the sender is told and ends its row instead of waiting
+        [Fact]
+        public void FileThatCannotBeSavedEndsBothRows()
+        {
+            string dir = NewFolder();
+            File.WriteAllText(Path.Combine(dir, "a.txt"), "a");
+            Directory.CreateDirectory(Path.Combine(dir, "save", "a.txt"));
+            MainForm main = NewMain();
+            UserNode self = SelfPeer(main);
+            self.ShowChatForm(main);
+            ChatForm chat = self.UserChatForm;
+            chat.SaveFolderPath = Path.Combine(dir, "save");
+            ListView revList = Field<ListView>(chat, "lvRevFile");
+            ListView sendList = Field<ListView>(chat, "lvSendFile");
+
+            Call(chat, "SendFile", Path.Combine(dir, "a.txt"));
+            Assert.True(PumpUntil(() => revList.Items.Count == 1, 5000));
+            Call(chat, "btnRevAll_Click", null, EventArgs.Empty);
+
+            Assert.True(PumpUntil(() => revList.Items.Count + sendList.Items.Count == 0, 10000));
+            string text = Field<RichTextBox>(chat, "rtbRecive").Text;
+            Assert.Contains("接收文件“a.txt”", text);
+            Assert.Contains("发送文件“a.txt”(1 B)时出错", text);
+            chat.Dispose();
+        }
+
+        // J4: a peer that closes before all it announced has come ends the read of an object or a file
+        [Fact]
+        public void ReadsEndWhenThePeerClosesEarly()
+        {
+            foreach (bool file in new[] { false, true })
+            {
+                TcpListener listener = new TcpListener(IPAddress.Loopback, 0);
+                listener.Start();
+                TcpClient peer = new TcpClient();
+                peer.Connect((IPEndPoint)listener.LocalEndpoint);
+                NetworkStream ns = listener.AcceptTcpClient().GetStream();
+                peer.GetStream().Write(BitConverter.GetBytes(5000L), 0, 8);
+                peer.GetStream().Write(new byte[1000], 0, 1000);
+                peer.Close();
+                string saved = Path.Combine(NewFolder(), "f.bin");
+                object got = "nothing yet";
+                Thread read = new Thread(delegate() { got = file ? (object)SharedFunction.CommonRevFile(saved, ns) : SharedFunction.TcpRevObject(ns); }) { IsBackground = true };
+                read.Start();
+
+                Assert.True(read.Join(5000));
+                Assert.Equal(file ? (object)false : null, got);
+                Assert.False(File.Exists(saved));
+            }
         }
 
         // J6: blacklist, move back to a group (becoming a friend), and the remark-name display mode

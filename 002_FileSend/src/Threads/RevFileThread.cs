@@ -163,7 +163,7 @@ namespace FileSend.Threads
                     Thread.Sleep(100);
                 }
             }
-            while (CurrentLength < TotalLength);
+            while (CurrentLength < TotalLength && this.MyState != ThreadStateEnum.Error);
         }
 
         private void WhenSelfCancel()
@@ -359,7 +359,10 @@ namespace FileSend.Threads
         {
             try
             {
-                faForm.faForm.htRevFileList.Add(this.faUN.UID + this.ThreadName, this);
+                lock (faForm.faForm.htRevFileList) //同步线程资源锁
+                {
+                    faForm.faForm.htRevFileList.Add(this.faUN.UID + this.ThreadName, this);
+                }
                 this.remoteStream.WriteTimeout = 5000;
                 this.remoteStream.ReadTimeout = 5000;
 
@@ -554,8 +557,9 @@ namespace FileSend.Threads
             {
                 Stop(); //关闭当前的界面
 
-                if (this.MyState == ThreadStateEnum.Reving)
+                if (this.MyState != ThreadStateEnum.SelfCancel && this.MyState != ThreadStateEnum.RemoteCancel)
                 {
+                    this.MyState = ThreadStateEnum.Error; //结束进度条线程
                     if (IsFileThread)
                     {
                         this.faForm.InsertSystemMessage(string.Format("接收文件“{0}”({1})时出错，原因：{2}。", this.rootFileNode.Name, SharedFunction.getFileLengthLevel(this.rootFileNode.Length, 2), ex.Message), ChatForm.InfoIcon.CriticalError);
@@ -577,7 +581,10 @@ namespace FileSend.Threads
             {
                 lock (faForm.faForm.htRevFileList) //同步线程资源锁
                 {
-                    faForm.faForm.htRevFileList.Remove(this.faUN.UID + this.ThreadName);
+                    if (faForm.faForm.htRevFileList[this.faUN.UID + this.ThreadName] == this)
+                    {
+                        faForm.faForm.htRevFileList.Remove(this.faUN.UID + this.ThreadName);
+                    }
                 }
             }
         }

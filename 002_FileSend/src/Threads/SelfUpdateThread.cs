@@ -106,18 +106,23 @@ namespace FileSend.Threads
             int bytesSent = 0;
             byte[] lst = new byte[bufferSize];
             FileStream fs = new FileStream(cFileNode.FullName, FileMode.Open, FileAccess.Read, FileShare.Read, 1024 * 1024);
-            if (fs.Length != 0)
+            try
             {
-                do
+                if (fs.Length != 0)
                 {
-                    bytesSent = fs.Read(lst, 0, bufferSize);
+                    do
+                    {
+                        bytesSent = fs.Read(lst, 0, bufferSize);
 
-                    SendStream.Write(lst, 0, bytesSent);
+                        SendStream.Write(lst, 0, bytesSent);
 
-                } while (bytesSent == bufferSize);
+                    } while (bytesSent == bufferSize);
+                }
             }
-
-            fs.Close();
+            finally
+            {
+                fs.Close();
+            }
         }
 
         void UpdateSelfOnline()

@@ -223,7 +223,8 @@ namespace FileSend.Threads
             try
             {
                 #region 发送union数据
-                faForm.faForm.htSendFileList.Add(faUN.UID + ThreadName, this);//顾名思义，把它放到发送文件表
+                lock (faForm.faForm.htSendFileList)
+                    faForm.faForm.htSendFileList.Add(faUN.UID + ThreadName, this);//顾名思义，把它放到发送文件表
                 sendTcpClient = new TcpClient();
                 sendTcpClient.Connect(faUN.MyIPEndPoint);
                 if (!sendTcpClient.Connected)
@@ -378,7 +379,8 @@ namespace FileSend.Threads
             {
                 CurrentLength = TotalLength;
                 lock (faForm.faForm.htSendFileList)
-                    faForm.faForm.htSendFileList.Remove(faUN.UID + ThreadName);//从列表中删除记录
+                    if (faForm.faForm.htSendFileList[faUN.UID + ThreadName] == this)
+                        faForm.faForm.htSendFileList.Remove(faUN.UID + ThreadName);//从列表中删除记录
             }
         }
 
