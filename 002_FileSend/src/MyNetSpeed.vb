@@ -86,7 +86,7 @@ Public Class MyNetSpeed
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         MyBase.OnPaint(e)
 
-        Dim G As Graphics = Me.CreateGraphics()
+        Dim G As Graphics = e.Graphics
 
         '计算某一格子的宽度,G.FillRectangle函数不支持小于1的宽度,故不用除法,而用减法间接实现
         Dim W As Double = (Me.Width - _MaxValue * SPWidth) / _MaxValue
@@ -135,6 +135,7 @@ Public Class MyNetSpeed
             ' H + 1, so all bars end at the same bottom line.
             G.FillRectangle(Sb, CInt((i - 1) * (W + SPWidth) + SPWidth), CInt((_MaxValue - i) * H) + 1, CInt(W), CInt(H * i))
         Next
+        Sb.Dispose()
     End Sub
 
     Public Event ValueChanged()

@@ -1111,7 +1111,7 @@ Partial Class frmChat
         'tmrWriteStatus
         '
         Me.tmrWriteStatus.Enabled = True
-        Me.tmrWriteStatus.Interval = bufferSize
+        Me.tmrWriteStatus.Interval = 1000
         '
         'ColumnHeader6
         '

@@ -177,6 +177,8 @@ Public Class frmFace
         For i As Integer = 0 To wCount
             g.DrawLine(p, i * picWidth - 1, 0, i * picWidth - 1, Height)
         Next
+        p.Dispose()
+        g.Dispose()
     End Sub
 
     Private Sub tcFaces_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) _

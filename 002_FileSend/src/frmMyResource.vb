@@ -29,7 +29,11 @@ Public Class frmMyResource
             ' adds a folder item.
             Me.ilFileLarge.Images.Add("Folder", getLargeFolderIcon)
             Me.ilFileSmall.Images.Add("Folder", getSmallFolderIcon)
-            For Each oneFile In Me.faForm.SharedPathList
+            ' The threads change the list and the icons through Invoke, which needs the window
+            ' handle before the form is shown; they get a copy of the paths because they remove
+            ' missing ones from SharedPathList.
+            Me.CreateHandle()
+            For Each oneFile In Me.faForm.SharedPathList.ToArray
                 _forViewThread = New Threading.Thread(AddressOf WhenDropDownThread)
                 _forViewThread.Start(New String() {oneFile})
             Next
@@ -66,12 +70,14 @@ Public Class frmMyResource
             ' Column 2 holds the type text written by AddItemToList. The item Name is the full
             ' path, which is also the key in the node dictionaries and SharedPathList.
             Dim selectedItemType As String = selectedItem.SubItems(2).Text
-            If selectedItemType = "文件" Then
-                Me.faForm.SharedFileNodes.Remove(selectedItem.Name)
-            ElseIf selectedItemType = "目录" Then
-                Me.faForm.SharedFolderNodes.Remove(selectedItem.Name)
-            End If
-            Me.faForm.SharedPathList.Remove(selectedItem.Name)
+            SyncLock Me.faForm.SharedPathList
+                If selectedItemType = "文件" Then
+                    Me.faForm.SharedFileNodes.Remove(selectedItem.Name)
+                ElseIf selectedItemType = "目录" Then
+                    Me.faForm.SharedFolderNodes.Remove(selectedItem.Name)
+                End If
+                Me.faForm.SharedPathList.Remove(selectedItem.Name)
+            End SyncLock
             Me.lvResources.Items.Remove(selectedItem)
         Next
 
@@ -79,7 +85,9 @@ Public Class frmMyResource
 
     ''' <summary>
     ''' obj must be a String array of paths, or Nothing. Paths already in the list are skipped, and
-    ''' paths that no longer exist are removed from all three collections.
+    ''' paths that no longer exist are removed from all three collections. The three collections are
+    ''' changed under a lock on SharedPathList, as several of these threads run at once; the list
+    ''' and its icons are changed on the form's thread once the form has a handle.
     ''' </summary>
     Private Sub WhenDropDownThread(ByVal obj As Object)
         Dim files() As String = CType(obj, String())
@@ -106,36 +114,44 @@ Public Class frmMyResource
                 ' extension.
                 Dim strIco As String = "default"
                 If fileInfo.Extension = "" Then
-                    If Not Me.ilFileSmall.Images.ContainsKey("default") Then
-                        Me.ilFileSmall.Images.Add("default", smallIcon)
-                        Me.ilFileLarge.Images.Add("default", largeIcon)
-                    End If
+                    OnFormThread(Sub()
+                                     If Not Me.ilFileSmall.Images.ContainsKey("default") Then
+                                         Me.ilFileSmall.Images.Add("default", smallIcon)
+                                         Me.ilFileLarge.Images.Add("default", largeIcon)
+                                     End If
+                                 End Sub)
                     strIco = "default"
-                ElseIf fileInfo.Extension <> ".exe" And fileInfo.Extension <> ".lnk" Then
+                ElseIf fileInfo.Extension.ToLower <> ".exe" And fileInfo.Extension.ToLower <> ".lnk" Then
                     '如果不是exe文件的话，用扩展名参加图标列表
-                    If Not Me.ilFileSmall.Images.ContainsKey(fileInfo.Extension) Then
-                        Me.ilFileSmall.Images.Add(fileInfo.Extension, smallIcon)
-                        Me.ilFileLarge.Images.Add(fileInfo.Extension, largeIcon)
-                    End If
+                    OnFormThread(Sub()
+                                     If Not Me.ilFileSmall.Images.ContainsKey(fileInfo.Extension) Then
+                                         Me.ilFileSmall.Images.Add(fileInfo.Extension, smallIcon)
+                                         Me.ilFileLarge.Images.Add(fileInfo.Extension, largeIcon)
+                                     End If
+                                 End Sub)
                     strIco = fileInfo.Extension
                 Else
-                    If Not Me.ilFileSmall.Images.ContainsKey(fileInfo.FullName) Then
-                        Me.ilFileSmall.Images.Add(fileInfo.FullName, smallIcon)
-                        Me.ilFileLarge.Images.Add(fileInfo.FullName, largeIcon)
-                    End If
+                    OnFormThread(Sub()
+                                     If Not Me.ilFileSmall.Images.ContainsKey(fileInfo.FullName) Then
+                                         Me.ilFileSmall.Images.Add(fileInfo.FullName, smallIcon)
+                                         Me.ilFileLarge.Images.Add(fileInfo.FullName, largeIcon)
+                                     End If
+                                 End Sub)
                     strIco = fileInfo.FullName
                 End If
-                AddItemToList(Me.lvResources, fileInfo.FullName, fileInfo.Name, strIco, fileInfo.Length)
+                OnFormThread(Sub() AddItemToList(Me.lvResources, fileInfo.FullName, fileInfo.Name, strIco, fileInfo.Length))
                 ' An existing node for the same path is replaced, so adding a path again refreshes
                 ' its node.
-                If Me.faForm.SharedFileNodes.ContainsKey(files(i)) Then
-                    Me.faForm.SharedFileNodes.Remove(files(i))
-                End If
-                Me.faForm.SharedFileNodes.Add(fileNode.FullName, fileNode)
-                If Not Me.faForm.SharedPathList.Contains(files(i)) Then
-                    'SharedPathList只添加顶级共享
-                    Me.faForm.SharedPathList.Add(files(i))
-                End If
+                SyncLock Me.faForm.SharedPathList
+                    If Me.faForm.SharedFileNodes.ContainsKey(files(i)) Then
+                        Me.faForm.SharedFileNodes.Remove(files(i))
+                    End If
+                    Me.faForm.SharedFileNodes.Add(fileNode.FullName, fileNode)
+                    If Not Me.faForm.SharedPathList.Contains(files(i)) Then
+                        'SharedPathList只添加顶级共享
+                        Me.faForm.SharedPathList.Add(files(i))
+                    End If
+                End SyncLock
             ElseIf IO.Directory.Exists(files(i)) Then
                 frmMain.PushDebugMessage("从本地读取共享文件夹信息中 " & files(i))
                 If Me.lvResources.Items.IndexOfKey(files(i)) >= 0 Then
@@ -144,34 +160,53 @@ Public Class frmMyResource
                 directoryInfo = New IO.DirectoryInfo(files(i))
                 ' The size is passed as -1 and then replaced with "读取信息" until the folder node is
                 ' built.
-                Dim lvItem As ListViewItem = AddItemToList(Me.lvResources, directoryInfo.FullName, directoryInfo.Name, "Folder", -1)
-                lvItem.SubItems(1).Text = "读取信息"
+                Dim lvItem As ListViewItem = Nothing
+                OnFormThread(Sub()
+                                 lvItem = AddItemToList(Me.lvResources, directoryInfo.FullName, directoryInfo.Name, "Folder", -1)
+                                 lvItem.SubItems(1).Text = "读取信息"
+                             End Sub)
                 folderNode = New FileSend.FileSysNode.FolderNode(directoryInfo, True)
                 frmMain.PushDebugMessage("从本地读取共享文件夹信息完毕 " & files(i))
                 ' The size text is written only while the form still has a window handle.
                 If lvItem IsNot Nothing And Me.IsHandleCreated Then
-                    lvItem.SubItems(1).Text = FileSysNode.FileSystem.getFileLengthLevel(folderNode.getLength, 2)
+                    OnFormThread(Sub() lvItem.SubItems(1).Text = FileSysNode.FileSystem.getFileLengthLevel(folderNode.getLength, 2))
                 End If
-                If Me.faForm.SharedFolderNodes.ContainsKey(files(i)) Then
-                    Me.faForm.SharedFolderNodes.Remove(files(i))
-                End If
-                Me.faForm.SharedFolderNodes.Add(folderNode.FullName, folderNode)
-                If Not Me.faForm.SharedPathList.Contains(files(i)) Then
-                    Me.faForm.SharedPathList.Add(files(i))
-                End If
+                SyncLock Me.faForm.SharedPathList
+                    If Me.faForm.SharedFolderNodes.ContainsKey(files(i)) Then
+                        Me.faForm.SharedFolderNodes.Remove(files(i))
+                    End If
+                    Me.faForm.SharedFolderNodes.Add(folderNode.FullName, folderNode)
+                    If Not Me.faForm.SharedPathList.Contains(files(i)) Then
+                        Me.faForm.SharedPathList.Add(files(i))
+                    End If
+                End SyncLock
             Else
                 '文件或目录不存在 只删除
-                If Me.faForm.SharedFileNodes.ContainsKey(files(i)) Then
-                    Me.faForm.SharedFileNodes.Remove(files(i))
-                End If
-                If Me.faForm.SharedFolderNodes.ContainsKey(files(i)) Then
-                    Me.faForm.SharedFolderNodes.Remove(files(i))
-                End If
-                If Me.faForm.SharedPathList.Contains(files(i)) Then
-                    Me.faForm.SharedPathList.Remove(files(i))
-                End If
+                SyncLock Me.faForm.SharedPathList
+                    If Me.faForm.SharedFileNodes.ContainsKey(files(i)) Then
+                        Me.faForm.SharedFileNodes.Remove(files(i))
+                    End If
+                    If Me.faForm.SharedFolderNodes.ContainsKey(files(i)) Then
+                        Me.faForm.SharedFolderNodes.Remove(files(i))
+                    End If
+                    If Me.faForm.SharedPathList.Contains(files(i)) Then
+                        Me.faForm.SharedPathList.Remove(files(i))
+                    End If
+                End SyncLock
             End If
         Next
+    End Sub
+
+    ''' <summary>
+    ''' Runs a change of the list or its icons on the form's thread, or here while the form has no
+    ''' handle (the background check is never shown).
+    ''' </summary>
+    Private Sub OnFormThread(ByVal change As MethodInvoker)
+        If Me.InvokeRequired Then
+            Me.Invoke(change)
+        Else
+            change()
+        End If
     End Sub
 
     ''' <summary>

@@ -67,12 +67,14 @@ Public Class frmSetting
         cbTopMost.Checked = faForm.TopMost
 
         ' "Default" marks the built-in hotkey. Any other string is shown as the custom hotkey
-        ' text.
+        ' text, and its saved key and modifiers stand until a new combination is typed.
         If faForm.ShowMainFormHotKeyStr = "Default" Then
             rbShowMainformDefault.Checked = True
         Else
             rbShowMainFormUser.Checked = True
             txtShowMainFormHotKey.Text = faForm.ShowMainFormHotKeyStr
+            ShowMainFormHotKey = faForm.ShowMainFormHotKey
+            ShowMainFormHotKeyM = faForm.ShowMainFormHotKeyM
         End If
 
         If faForm.CutScreenHotKeyStr = "Default" Then
@@ -80,6 +82,8 @@ Public Class frmSetting
         Else
             rbCutScreenUser.Checked = True
             txtCutScreenHotKey.Text = faForm.CutScreenHotKeyStr
+            CutScreenHotKey = faForm.CutScreenHotKey
+            CutScreenHotKeyM = faForm.CutScreenHotKeyM
         End If
 
         If faForm.IsClickEnterSendMessage Then
@@ -93,10 +97,10 @@ Public Class frmSetting
         ' The picture box shares the main window's Image object.
         pbHeadIcon.Image = frmMain.pbUser.Image
         With faForm
-            ' TotalDays is rounded, not truncated, by the cast. For example, 1.75 days gives 2.
+            ' Whole days only; the rest is shown as hours. For example, 1.75 days gives 1 and 18.
             lblOnlineTimeSpan.Text = _
                 String.Format("{0}天 {1}时 {2}分 {3}秒", _
-                              CType(.OnlineTimeSpan.TotalDays, Int32), _
+                              .OnlineTimeSpan.Days, _
                               .OnlineTimeSpan.Hours, _
                               .OnlineTimeSpan.Minutes, _
                               .OnlineTimeSpan.Seconds)
@@ -235,7 +239,7 @@ Public Class frmSetting
         Else
             faForm.ShowMainFormHotKeyStr = txtShowMainFormHotKey.Text
             ' Uses the key and modifiers captured in KeyUp. If nothing was typed in this session,
-            ' both are 0.
+            ' they are the saved ones.
             faForm.ShowMainFormHotKey = ShowMainFormHotKey
             faForm.ShowMainFormHotKeyM = ShowMainFormHotKeyM
             AddHotKey(faForm.toRegObject.Handle, 0, ShowMainFormHotKeyM, ShowMainFormHotKey)
@@ -249,7 +253,7 @@ Public Class frmSetting
         Else
             faForm.CutScreenHotKeyStr = txtCutScreenHotKey.Text
             faForm.CutScreenHotKey = CutScreenHotKey
-            faForm.ShowMainFormHotKeyM = CutScreenHotKeyM
+            faForm.CutScreenHotKeyM = CutScreenHotKeyM
             AddHotKey(faForm.toRegObject.Handle, 1, CutScreenHotKeyM, CutScreenHotKey)
         End If
 
@@ -419,18 +423,18 @@ Public Class frmSetting
         End If
 
         If tb.Equals(txtShowMainFormHotKey) Then
-            ShowMainFormHotKey = e.KeyValue
+            ShowMainFormHotKey = e.KeyCode
             ShowMainFormHotKeyM = fskeyMod.MOD_NONE
         ElseIf tb.Equals(txtCutScreenHotKey) Then
-            CutScreenHotKey = e.KeyValue
+            CutScreenHotKey = e.KeyCode
             CutScreenHotKeyM = fskeyMod.MOD_NONE
         End If
         CheckMod(sender, e)
 
         ' 16, 17 and 18 are the Shift, Ctrl and Alt key codes (Keys.ShiftKey, ControlKey, Menu).
-        If e.KeyValue = 16 Or _
-            e.KeyValue = 17 Or _
-            e.KeyValue = 18 Then Exit Sub
+        If e.KeyCode = 16 Or _
+            e.KeyCode = 17 Or _
+            e.KeyCode = 18 Then Exit Sub
         ' Modifier flags are summed onto MOD_NONE. For example, holding Ctrl and Alt while
         ' releasing S gives MOD_CONTROL + MOD_ALT and the text "Ctrl + Alt + S".
         If e.Control Then
@@ -460,7 +464,7 @@ Public Class frmSetting
             IsCutScreenInputHotKey = True
         End If
 
-        tb.Text &= [Enum].GetName(GetType(Keys), e.KeyValue)
+        tb.Text &= [Enum].GetName(GetType(Keys), e.KeyCode)
 
         ' Locks the box after a full combination is captured; clicking it again reopens capture.
         tb.ReadOnly = True

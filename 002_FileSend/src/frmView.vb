@@ -99,6 +99,8 @@ Public Class frmView
 
         Catch ex As Exception
             frmMain.PushDebugMessage("Error From frmView._AddNodeToTree.原因:" & ex.Message)
+            ' The loading text gives way to the error, so the window does not seem to load forever.
+            If Me.IsHandleCreated Then Me.BeginInvoke(New MethodInvoker(Sub() Me.lblLoading.Text = "加载失败:" & ex.Message))
         End Try
     End Sub
 #End Region

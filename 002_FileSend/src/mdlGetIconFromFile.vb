@@ -23,7 +23,19 @@ Module mdlGetIconFromFile
         Return ExtractIconEx(lpszFile, niconIndex, phiconLarge, phiconSmall, nIcons)
     End Function
     '释放内存中图标所占的资源
-    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As Long) As Long
+    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Long
+    ''' <summary>
+    ''' Icon.FromHandle does not own its handle, so callers hand out a Clone, which owns a copy, and
+    ''' then destroy both extracted handles here. Off Windows they are the shared blank ones and stay.
+    ''' </summary>
+    Private Sub DestroyIcons(ByRef hLarge As IntPtr, ByRef hSmall As IntPtr)
+        If frmMain.IsRunOnWindows Then
+            If hLarge <> IntPtr.Zero Then DestroyIcon(hLarge)
+            If hSmall <> IntPtr.Zero Then DestroyIcon(hSmall)
+        End If
+        hLarge = IntPtr.Zero
+        hSmall = IntPtr.Zero
+    End Sub
     '获取全路径的大图标
     Friend Function getLargeIconFromFIle(fileName As String, iconIndex As Integer) As System.Drawing.Icon
         '获取默认图标
@@ -35,9 +47,11 @@ Module mdlGetIconFromFile
         Dim hsh As IntPtr = IntPtr.Zero
         ' This runs before any lookup, so the fallback exists even when the lookup fails.
         Call ExtractIcon(shellPath, 0, hl, hsh, 1)
-        Dim empty As Icon = Icon.FromHandle(hl)
+        Dim empty As Icon = Icon.FromHandle(hl).Clone()
+        DestroyIcons(hl, hsh)
 
-        Dim extension As String = My.Computer.FileSystem.GetFileInfo(fileName).Extension
+        ' Compared in lower case, as Windows names extensions in any case.
+        Dim extension As String = My.Computer.FileSystem.GetFileInfo(fileName).Extension.ToLower
         Try
             If extension = "" Then
                 Return empty
@@ -45,19 +59,21 @@ Module mdlGetIconFromFile
                 Dim key As Microsoft.Win32.RegistryKey = My.Computer.Registry.ClassesRoot
                 ' If the extension has no registry key, the icon is read from the passed file and
                 ' index.
-                If key.OpenSubKey(extension, False) IsNot Nothing Then
+                Using extKey As RegistryKey = key.OpenSubKey(extension, False)
+                    If extKey IsNot Nothing Then
 
-                    ' The extension key's default value names the type key, whose DefaultIcon
-                    ' default value is "path,index". For example, "C:\a.dll,3" gives file C:\a.dll
-                    ' and index 3. A missing key or a value with no comma throws, and the Catch
-                    ' returns the fallback.
-                    key = key.OpenSubKey(key.OpenSubKey(extension, False).GetValue("").ToString, False)
-                    key = key.OpenSubKey("DefaultIcon", False)
-                    Dim strDefaultIcon As String = key.GetValue("").ToString
-                    Dim ligoIcon() As String = strDefaultIcon.Split(",")
-                    fileName = ligoIcon(0)
-                    iconIndex = Integer.Parse(ligoIcon(1))
-                End If
+                        ' The extension key's default value names the type key, whose DefaultIcon
+                        ' default value is "path,index". For example, "C:\a.dll,3" gives file C:\a.dll
+                        ' and index 3. A missing key or a value with no comma throws, and the Catch
+                        ' returns the fallback. Each opened key is closed again.
+                        Using typeKey As RegistryKey = key.OpenSubKey(extKey.GetValue("").ToString, False), iconKey As RegistryKey = typeKey.OpenSubKey("DefaultIcon", False)
+                            Dim strDefaultIcon As String = iconKey.GetValue("").ToString
+                            Dim ligoIcon() As String = strDefaultIcon.Split(",")
+                            fileName = ligoIcon(0)
+                            iconIndex = Integer.Parse(ligoIcon(1))
+                        End Using
+                    End If
+                End Using
             ElseIf extension = ".exe" Then
                 ' An .exe that does not exist uses shell32 icon 2 instead.
                 If Not File.Exists(fileName) Then
@@ -73,9 +89,11 @@ Module mdlGetIconFromFile
             If hsh = IntPtr.Zero Then
                 Return empty
             End If
-            Return Icon.FromHandle(hl)
+            Return Icon.FromHandle(hl).Clone()
         Catch ex As Exception
             Return empty
+        Finally
+            DestroyIcons(hl, hsh)
         End Try
 
     End Function
@@ -90,23 +108,26 @@ Module mdlGetIconFromFile
         Dim hsh As IntPtr = IntPtr.Zero
         Call ExtractIcon(shellPath, 0, hl, hsh, 1)
         ' Same steps as the large variant, but every result uses the small handle.
-        Dim empty As Icon = Icon.FromHandle(hsh)
+        Dim empty As Icon = Icon.FromHandle(hsh).Clone()
+        DestroyIcons(hl, hsh)
 
-        Dim extension As String = My.Computer.FileSystem.GetFileInfo(fileName).Extension
+        Dim extension As String = My.Computer.FileSystem.GetFileInfo(fileName).Extension.ToLower
         Try
             If extension = "" Then
                 Return empty
             ElseIf extension <> ".exe" And extension <> ".lnk" Then
                 Dim key As Microsoft.Win32.RegistryKey = My.Computer.Registry.ClassesRoot
-                If key.OpenSubKey(extension, False) IsNot Nothing Then
+                Using extKey As RegistryKey = key.OpenSubKey(extension, False)
+                    If extKey IsNot Nothing Then
 
-                    key = key.OpenSubKey(key.OpenSubKey(extension, False).GetValue("").ToString, False)
-                    key = key.OpenSubKey("DefaultIcon", False)
-                    Dim strDefaultIcon As String = key.GetValue("").ToString
-                    Dim ligoIcon() As String = strDefaultIcon.Split(",")
-                    fileName = ligoIcon(0)
-                    iconIndex = Integer.Parse(ligoIcon(1))
-                End If
+                        Using typeKey As RegistryKey = key.OpenSubKey(extKey.GetValue("").ToString, False), iconKey As RegistryKey = typeKey.OpenSubKey("DefaultIcon", False)
+                            Dim strDefaultIcon As String = iconKey.GetValue("").ToString
+                            Dim ligoIcon() As String = strDefaultIcon.Split(",")
+                            fileName = ligoIcon(0)
+                            iconIndex = Integer.Parse(ligoIcon(1))
+                        End Using
+                    End If
+                End Using
             ElseIf extension = ".exe" Then
                 If Not File.Exists(fileName) Then
                     fileName = shellPath
@@ -120,9 +141,11 @@ Module mdlGetIconFromFile
             If hsh = IntPtr.Zero Then
                 Return empty
             End If
-            Return Icon.FromHandle(hsh)
+            Return Icon.FromHandle(hsh).Clone()
         Catch ex As Exception
             Return empty
+        Finally
+            DestroyIcons(hl, hsh)
         End Try
     End Function
     '获取windows默认文件夹图标

@@ -16,10 +16,11 @@ Module mdlRwIniFile
     End Function
     Friend Function WriteIni(ByVal strSectionName As String, ByVal strKeyName As String, ByVal strValue As String, ByVal fileName As String) As Boolean
         Dim intResult As Integer = WritePrivateProfileString(strSectionName, strKeyName, strValue, fileName)
-        ' Failure is reported only by this exception. The Boolean result is never assigned.
+        ' Failure is reported by this exception; a successful write returns True.
         If intResult = 0 Then
             Throw New IOException("配置文件写入失败。")
         End If
+        Return True
     End Function
 End Module
 End Namespace

@@ -40,7 +40,7 @@ Public Class FileNode
         Me.Extension = fi.Extension
         Me.Attributes = fi.Attributes
         ' Only .exe files shown to the user get icons. Other files leave both icons Nothing.
-        If Me.Extension = ".exe" And IsViewFile Then
+        If Me.Extension.ToLower = ".exe" And IsViewFile Then
             '获取文件中的图标，只获取第一个图标
             largeIcon = mdlGetIconFromFile.getLargeIconFromFIle(Me.FullName, 0).ToBitmap
             smallIcon = mdlGetIconFromFile.getSmallIconFromFIle(Me.FullName, 0).ToBitmap
