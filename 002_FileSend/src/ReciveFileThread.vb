@@ -90,9 +90,12 @@ Partial Public Class ReciveFileThread
                     ' Example: total 100 MB, resumed at 40 MB, now at 70 MB after 10 s gives 3
                     ' MB/s and 30 MB / 3 = 10 s left.
                     speed = (cPosition - BreakPointLength) / (Now - StartTime).TotalSeconds
-                    RemainTime = TimeSpan.FromSeconds((TotalLength - cPosition) / speed)
-                    ' Keeps the first 8 characters, the "hh:mm:ss" part.
-                    newListViewItem.SubItems(5).Text = RemainTime.ToString.Substring(0, 8)
+                    ' With nothing received yet in this session there is no speed and so no time left.
+                    If speed > 0 Then
+                        RemainTime = TimeSpan.FromSeconds((TotalLength - cPosition) / speed)
+                        ' Keeps the first 8 characters, the "hh:mm:ss" part.
+                        newListViewItem.SubItems(5).Text = RemainTime.ToString.Substring(0, 8)
+                    End If
                 End If
                 LastTime = Now
                 LastLength = cPosition
@@ -104,7 +107,9 @@ Partial Public Class ReciveFileThread
                 newListViewItem.SubItems(2).Text = "暂停"
                 IsPause = True
                 ' Freeing the slot lets a queued transfer start while this one is paused.
-                htActiveSockets.Remove(threadName) 'Push前将激活的线程数减1
+                SyncLock htActiveSockets
+                    htActiveSockets.Remove(threadName) 'Push前将激活的线程数减1
+                End SyncLock
                 While True
                     If newListViewItem.ForeColor = FileSysNode.InfoColor.AcceptColor Then
                         newListViewItem.SubItems(2).Text = "排队中"
@@ -523,8 +528,10 @@ Partial Public Class ReciveFileThread
             RevPushResult(ex.Message, Color.Red)
             RevPushResult(String.Format("文件(夹) {0} 接收出错!", threadName), Color.Red)
         Finally
-            htSockets.Remove(threadName)
-            htActiveSockets.Remove(threadName)
+            ' Only this transfer's own entries are removed: a second transfer of the same name fails
+            ' at the Add above and leaves the running one's socket and slot in place.
+            If htSockets(threadName) Is remoteTcpClient.Client Then htSockets.Remove(threadName)
+            If htActiveSockets(threadName) Is remoteTcpClient.Client Then htActiveSockets.Remove(threadName)
             ' The "*" prefix keeps the lookup by threadName in initRev from finding this finished
             ' row.
             newListViewItem.Name = "*" & newListViewItem.Name
@@ -532,8 +539,11 @@ Partial Public Class ReciveFileThread
             ' match the new row order.
             If htActiveSockets.Count <= 1 Then
                 SyncLock sForm.lvRevFiles
-                    sForm.lvRevFiles.Items.Remove(newListViewItem)
-                    sForm.lvRevFiles.Items.Add(newListViewItem)
+                    ' The list is changed on the form's own thread only.
+                    If sForm.IsHandleCreated Then sForm.Invoke(New MethodInvoker(Sub()
+                                                                                     sForm.lvRevFiles.Items.Remove(newListViewItem)
+                                                                                     sForm.lvRevFiles.Items.Add(newListViewItem)
+                                                                                 End Sub))
                     sForm.ResetPBPosition(sForm.lvRevFiles, sForm.htRevProgressBars)
                 End SyncLock
 

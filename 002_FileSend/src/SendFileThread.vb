@@ -87,8 +87,10 @@ Partial Public Class SendFileThread
 
                 If cPosition > 0 Then
                     Dim dSpeed As Double = (Me.cPosition - Me.BreakPointLength) / ((Now - StartTime).TotalSeconds) '计算下载速度
-                    Dim ts As New TimeSpan(0, 0, Convert.ToInt32((TotalLength - cPosition) / dSpeed))
-                    newListViewItem.SubItems(5).Text = ts.ToString.Substring(0, 8) '剩余时间 = (总的长度-已完成的长度)/速度
+                    If dSpeed > 0 Then '断点前的部分不算速度, 本次还没有发送时没有剩余时间
+                        Dim ts As New TimeSpan(0, 0, Convert.ToInt32((TotalLength - cPosition) / dSpeed))
+                        newListViewItem.SubItems(5).Text = ts.ToString.Substring(0, 8) '剩余时间 = (总的长度-已完成的长度)/速度
+                    End If
                 End If
 
                 LastShowTime = Now
@@ -129,6 +131,7 @@ Partial Public Class SendFileThread
                     Me.BreakPointLength += cFileNode.Length
                     frmMain.PushDebugMessage(String.Format("文件 {0} 已正确存在.", cFileNode.RelativeName))
                     SendPushResult(String.Format("文件 {0} 已正确存在.", cFileNode.RelativeName), Color.Blue)
+                    myFileStream.Close()
                     Exit Sub
                 Else
                     SendStream.WriteByte(0)
@@ -264,8 +267,11 @@ Partial Public Class SendFileThread
                 newListViewItem.Name = "*" + newListViewItem.Name
                 If htActiveSockets.Count <= 1 Then
                     SyncLock sForm.lvSendFiles.Items
-                        sForm.lvSendFiles.Items.Remove(newListViewItem)
-                        sForm.lvSendFiles.Items.Add(newListViewItem)
+                        '列表只在窗口的线程中改动
+                        If sForm.IsHandleCreated Then sForm.Invoke(New MethodInvoker(Sub()
+                                                                                         sForm.lvSendFiles.Items.Remove(newListViewItem)
+                                                                                         sForm.lvSendFiles.Items.Add(newListViewItem)
+                                                                                     End Sub))
                         sForm.ResetPBPosition(sForm.lvSendFiles, sForm.htSendProgressBars)
                     End SyncLock
                 End If
@@ -281,6 +287,7 @@ Partial Public Class SendFileThread
                         newListViewItem.SubItems(2).Text = "错误"
                 End Select
             End If
+            Client.Close()
 
         End Try
     End Sub

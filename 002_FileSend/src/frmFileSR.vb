@@ -239,38 +239,41 @@ Public Class frmFileSR
                 '缩略图
                 Dim oneSmallIcon As Icon = FileSend.mdlGetIconFromFile.getSmallIconFromFIle(fInfo.FullName, 0)
                 Dim oneLargeIcon As Icon = FileSend.mdlGetIconFromFile.getLargeIconFromFIle(fInfo.FullName, 0)
-                Dim itemKey As String = "default"
-                If fInfo.Extension = "" Then
-                    If Not ilFileSmall.Images.ContainsKey("default") Then
-                        ilFileSmall.Images.Add("default", oneSmallIcon)
-                        ilFileLarge.Images.Add("default", oneLargeIcon)
+                '列表与图标只在窗口的线程中改动
+                Me.Invoke(New MethodInvoker(Sub()
+                    Dim itemKey As String = "default"
+                    If fInfo.Extension = "" Then
+                        If Not ilFileSmall.Images.ContainsKey("default") Then
+                            ilFileSmall.Images.Add("default", oneSmallIcon)
+                            ilFileLarge.Images.Add("default", oneLargeIcon)
+                        End If
+                        itemKey = "default"
+                    ElseIf fInfo.Extension <> ".exe" And fInfo.Extension <> ".lnk" Then
+                        If Not ilFileSmall.Images.ContainsKey(fInfo.Extension) Then
+                            ilFileSmall.Images.Add(fInfo.Extension, oneSmallIcon)
+                            ilFileLarge.Images.Add(fInfo.Extension, oneLargeIcon)
+                        End If
+                        itemKey = fInfo.Extension
+                    Else
+                        If Not ilFileSmall.Images.ContainsKey(fInfo.FullName) Then
+                            ilFileSmall.Images.Add(fInfo.FullName, oneSmallIcon)
+                            ilFileLarge.Images.Add(fInfo.FullName, oneLargeIcon)
+                        End If
+                        itemKey = fInfo.FullName
                     End If
-                    itemKey = "default"
-                ElseIf fInfo.Extension <> ".exe" And fInfo.Extension <> ".lnk" Then
-                    If Not ilFileSmall.Images.ContainsKey(fInfo.Extension) Then
-                        ilFileSmall.Images.Add(fInfo.Extension, oneSmallIcon)
-                        ilFileLarge.Images.Add(fInfo.Extension, oneLargeIcon)
-                    End If
-                    itemKey = fInfo.Extension
-                Else
-                    If Not ilFileSmall.Images.ContainsKey(fInfo.FullName) Then
-                        ilFileSmall.Images.Add(fInfo.FullName, oneSmallIcon)
-                        ilFileLarge.Images.Add(fInfo.FullName, oneLargeIcon)
-                    End If
-                    itemKey = fInfo.FullName
-                End If
 
-                AddItemToList(fInfo.FullName, fInfo.Name, itemKey, "上传", fInfo.Length)
+                    AddItemToList(fInfo.FullName, fInfo.Name, itemKey, "上传", fInfo.Length)
 
-                '启动线程,发送文件
-                Dim sfThread As SendFileThread = New SendFileThread(fNode, Me, htSendFileSockets)
-                sfThread.Start()
+                    '启动线程,发送文件
+                    Dim sfThread As SendFileThread = New SendFileThread(fNode, Me, htSendFileSockets)
+                    sfThread.Start()
+                End Sub))
             ElseIf IO.Directory.Exists(fList(i)) Then
                 '分析该目录
-                PushResult("从本地读取文件夹信息中 " & fList(i), Color.DarkGreen)
+                Me.Invoke(New PushResultDelegate(AddressOf PushResult), "从本地读取文件夹信息中 " & fList(i), Color.DarkGreen)
                 Dim dirFolder As IO.DirectoryInfo = New IO.DirectoryInfo(fList(i))
                 Dim ufolder As FileSysNode.FolderNode = New FileSysNode.FolderNode(dirFolder, True)
-                PushResult("从本地读取文件夹信息完毕 " & fList(i), Color.Blue)
+                Me.Invoke(New PushResultDelegate(AddressOf PushResult), "从本地读取文件夹信息完毕 " & fList(i), Color.Blue)
                 If lvFiles.Items.IndexOfKey(dirFolder.FullName) >= 0 Then
                     MsgBox(String.Format("文件夹 {0} 已存在于传送列表中!", dirFolder.FullName), MsgBoxStyle.Exclamation)
                     Continue For
@@ -279,9 +282,11 @@ Public Class frmFileSR
                     MsgBox(String.Format("文件夹 {0} 中无任何文件!", dirFolder.FullName), MsgBoxStyle.Exclamation)
                     Continue For
                 End If
-                AddItemToList(dirFolder.FullName, dirFolder.Name, "Folder", "上传", ufolder.getLength)
-                Dim sfThread As SendFileThread = New SendFileThread(ufolder, Me, htSendFileSockets)
-                sfThread.Start()
+                Me.Invoke(New MethodInvoker(Sub()
+                    AddItemToList(dirFolder.FullName, dirFolder.Name, "Folder", "上传", ufolder.getLength)
+                    Dim sfThread As SendFileThread = New SendFileThread(ufolder, Me, htSendFileSockets)
+                    sfThread.Start()
+                End Sub))
             End If
         Next
     End Sub

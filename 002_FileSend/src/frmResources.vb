@@ -111,7 +111,8 @@ Public Class frmResources
 
     Private Sub _RefrushResource()
         ' Users are keyed by IP in lvUsers, and their SubItems(3) holds the port.
-        For Each lvi As ListViewItem In faForm.lvUsers.Items
+        ' The list is copied on the main form's thread, which adds and removes users meanwhile.
+        For Each lvi As ListViewItem In faForm.Invoke(New Func(Of ArrayList)(Function() New ArrayList(faForm.lvUsers.Items)))
             Dim ipAddress As String = lvi.Name
             Dim port As Integer = Integer.Parse(lvi.SubItems(3).Text)
             ' One thread per peer, so a peer that is slow or unreachable does not hold up the
@@ -202,7 +203,12 @@ Public Class frmResources
         Dim newPt As New Net.IPEndPoint(Net.IPAddress.Parse(ipAddress), port)
         Dim client As New Net.Sockets.TcpClient()
 
-        client.Connect(newPt)
+        Try
+            client.Connect(newPt)
+        Catch ex As Exception
+            frmMain.PushDebugMessage("Error From frmResources._DownloadResource.原因:" & ex.Message)
+            Exit Sub
+        End Try
         Dim clientStream As Net.Sockets.NetworkStream = client.GetStream()
         Dim returnCmd As String = String.Empty
         Select Case resType

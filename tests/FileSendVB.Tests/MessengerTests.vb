@@ -114,6 +114,51 @@ Public Class MessengerTests
             Press(cf, cf.lvRevFiles.Items(small), "tsControlRev", "btnPlayRev")
             Assert.True(PumpUntil(Function() File.Exists(Path.Combine(cf.cbSaveDir.Text, "small.bin")), 10000))
             Assert.Equal(File.ReadAllBytes(small), File.ReadAllBytes(Path.Combine(cf.cbSaveDir.Text, "small.bin")))
+            ' a folder sent again: its big files are checked as already there (no new bytes for seconds), and
+            ' sub/d.bin, whose .tmp holds other bytes, is sent whole, not resumed after them
+            Dim folder As String = Path.Combine(NewFolder(), "resume")
+            cf.cbSaveDir.Text = NewFolder()
+            For Each dir As String In New String() {folder, Path.Combine(cf.cbSaveDir.Text, "resume")}
+                Directory.CreateDirectory(Path.Combine(dir, "sub"))
+                For Each name As String In New String() {"b.bin", "c.bin", "e.bin"}
+                    Using fs As New FileStream(Path.Combine(dir, name), FileMode.Create)
+                        fs.SetLength(64L * 1048576)
+                    End Using
+                Next
+            Next
+            File.WriteAllBytes(Path.Combine(folder, "sub", "d.bin"), Enumerable.Range(0, 3000).Select(Function(n) CByte(n Mod 251)).ToArray())
+            File.WriteAllBytes(Path.Combine(cf.cbSaveDir.Text, "resume", "sub", "d.bin.tmp"), New Byte(999) {})
+            DropFile(cf.rtbSend, folder)
+            Assert.True(PumpUntil(Function() cf.lvRevFiles.Items.ContainsKey(folder), 10000))
+            rev = cf.lvRevFiles.Items(folder)
+            snd = cf.lvSendFiles.Items(folder)
+            Press(cf, rev, "tsControlRev", "btnPlayRev")
+            ' 文件夹已存在，是否检查断点并续传？ Yes
+            Assert.True(PumpUntil(Function() Application.OpenForms.OfType(Of Form)().Any(Function(f) f.Modal), 10000))
+            Dim ask As Form = Application.OpenForms.OfType(Of Form)().First(Function(f) f.Modal)
+            ask.BeginInvoke(New MethodInvoker(Sub() ask.DialogResult = DialogResult.Yes))
+            Assert.True(PumpUntil(Function() rev.SubItems(2).Text = "完成" AndAlso snd.SubItems(2).Text = "完成", 30000))
+            Assert.Equal(File.ReadAllBytes(Path.Combine(folder, "sub", "d.bin")), File.ReadAllBytes(Path.Combine(cf.cbSaveDir.Text, "resume", "sub", "d.bin")))
+            ' 共享资源: a file asked for from a peer that has gone, beside one from a peer that is there, which arrives
+            Dim gone As New TcpListener(Net.IPAddress.Loopback, 0)
+            gone.Start()
+            fm.lvUsers.Items.Add("127.0.0.2", "Gone", "127.0.0.2").SubItems.AddRange(New String() {"", "127.0.0.2", CType(gone.LocalEndpoint, Net.IPEndPoint).Port.ToString, "2.1.3.0"})
+            gone.Stop()
+            Dim sharedFile As String = Path.Combine(NewFolder(), "shared.txt")
+            File.WriteAllText(sharedFile, "shared")
+            fm.SharedFileNodes.Add(sharedFile, New FileSysNode.FileNode(New FileInfo(sharedFile), New DirectoryInfo(Path.GetDirectoryName(sharedFile))))
+            CType(fm.Controls.Find("tsMain", True)(0), ToolStrip).Items("btnResources").PerformClick()
+            Dim rf As frmResources = Application.OpenForms.OfType(Of frmResources)().Single()
+            Assert.True(PumpUntil(Function() rf.lvResources.Items.ContainsKey("127.0.0.1|" & sharedFile), 10000))
+            Dim ht As New Hashtable
+            ht(sharedFile) = fm.SharedFileNodes(sharedFile)
+            rf.PushNode(ht, "127.0.0.2", "文件")
+            rf.lvResources.Items("127.0.0.1|" & sharedFile).Selected = True
+            rf.lvResources.Items("127.0.0.2|" & sharedFile).Selected = True
+            rf.btnDownload.PerformClick()
+            Assert.True(PumpUntil(Function() cf.lvRevFiles.Items.ContainsKey(sharedFile), 10000))
+            PumpUntil(Function() False, 1000)
+            rf.Close()
             ' 设置 used in the dialog's own loop; then a collection finds no Graphics left locked
             fm.BeginInvoke(New MethodInvoker(Sub()
                                                  Dim fs As frmSetting = Application.OpenForms.OfType(Of frmSetting)().Single()
@@ -143,6 +188,18 @@ Public Class MessengerTests
         tc.GetStream().Write(BitConverter.GetBytes(100L * 1048576 + 1), 0, 8)
         Assert.Null(FileSysNode.FileSystem.TcpRevObject(server.GetStream()))
         Assert.Equal(0, tc.GetStream().Read(New Byte(0) {}, 0, 1))
+        listener.Stop()
+    End Sub
+
+    <Fact()> _
+    Public Sub ObjectsOfATypeNoPeerSendsAreReadAsNothing()
+        Dim listener As New TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        Dim tc As New TcpClient("127.0.0.1", CType(listener.LocalEndpoint, Net.IPEndPoint).Port)
+        Dim server As TcpClient = listener.AcceptTcpClient()
+        Dim sender As New Thread(Sub() FileSysNode.FileSystem.TcpSendObject(New Version(1, 2), tc.GetStream()))
+        sender.Start()
+        Assert.Null(FileSysNode.FileSystem.TcpRevObject(server.GetStream()))
         listener.Stop()
     End Sub
 

@@ -79,7 +79,8 @@ Namespace FileSend.FileSysNode
                 End If
                 frmMain.PushDebugMessage(String.Format("文件 {0} 发送完毕,大小:{1}", newFileName, getFileLengthLevel(fs.Length, 2)))
             Catch ex As Exception
-
+                fs.Close()
+                Throw
             End Try
 
             fs.Close()
@@ -165,6 +166,7 @@ Namespace FileSend.FileSysNode
         ''' <remarks></remarks>
         Public Shared Function ToObject(ByVal [out] As MemoryStream) As Object
             Dim binFT As New BinaryFormatter
+            binFT.Binder = New NetObjectBinder
             Dim oT As Object
             Try
                 [out].Position = 0
@@ -174,6 +176,20 @@ Namespace FileSend.FileSysNode
             End Try
             Return oT
         End Function
+        ''' <summary>
+        ''' 网络对象只还原对方会发送的类型, 其他类型按读取失败处理(ToObject 返回 Nothing)
+        ''' </summary>
+        Private Class NetObjectBinder
+            Inherits System.Runtime.Serialization.SerializationBinder
+            Private Shared ReadOnly AllowedTypes() As Type = {GetType(String), GetType(Long), GetType(Hashtable), GetType(FileNode), GetType(FileNode()), GetType(List(Of FileNode)), _
+                GetType(FolderNode), GetType(FolderNode()), GetType(List(Of FolderNode)), GetType(FileAttributes), GetType(DirectoryInfo), GetType(Bitmap), _
+                GetType(NormalMsg), GetType(SystemMsg), GetType(frmMain.SelfInfoClass), GetType(frmMain.SelfInfoClass.UDPType)}
+            Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+                Dim t As Type = Type.GetType(typeName & ", " & assemblyName)
+                If Array.IndexOf(AllowedTypes, t) < 0 Then Throw New System.Runtime.Serialization.SerializationException("不接收的对象类型:" & typeName)
+                Return t
+            End Function
+        End Class
         ''' <summary>
         ''' 通用网络发送对象
         ''' </summary>
@@ -317,9 +333,17 @@ Namespace FileSend.FileSysNode
                 Return String.Empty
             End If
             Dim FS As New FileStream(fileName, FileMode.Open, FileAccess.Read, FileShare.Read)
-            FS.Seek(length, SeekOrigin.End)
             Dim CP As New MD5CryptoServiceProvider
-            Dim buff() As Byte = CP.ComputeHash(FS)
+            Dim ReadBuffer(bufferSize - 1) As Byte
+            Dim ReadByteCount As Integer
+            Do While length > 0 '只计算文件前 length 个字节(断点之前的部分)
+                ReadByteCount = FS.Read(ReadBuffer, 0, Convert.ToInt32(Math.Min(bufferSize, length)))
+                If ReadByteCount = 0 Then Exit Do
+                CP.TransformBlock(ReadBuffer, 0, ReadByteCount, ReadBuffer, 0)
+                length -= ReadByteCount
+            Loop
+            CP.TransformFinalBlock(ReadBuffer, 0, 0)
+            Dim buff() As Byte = CP.Hash
             FS.Close()
             rtnMD5 = BitConverter.ToString(buff).Replace("-", "")
             Return rtnMD5
