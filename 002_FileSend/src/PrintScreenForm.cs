@@ -79,6 +79,9 @@ namespace FileSend {
             if (disposing && (components != null)) {
                 components.Dispose();
             }
+            if (disposing && (memoryImage != null)) {
+                memoryImage.Dispose();
+            }
             base.Dispose(disposing);
         }
 
@@ -113,6 +116,8 @@ namespace FileSend {
             memoryImage = new Bitmap(ImageSize.Width, ImageSize.Height, MyGraphics);
             var memoryGraphics = System.Drawing.Graphics.FromImage(memoryImage);
             memoryGraphics.CopyFromScreen(0, 0, 0, 0, ImageSize);
+            memoryGraphics.Dispose();
+            MyGraphics.Dispose();
             this.BackgroundImage = memoryImage;
         }
 
@@ -151,8 +156,10 @@ namespace FileSend {
                 var copyImage = new Bitmap(BackgroundImage, width, height);
                 Graphics graph = Graphics.FromImage(copyImage);
                 graph.DrawImage(memoryImage, new Rectangle(0, 0, width, height), new Rectangle(LeftTopPoint, new Size(width, height)), GraphicsUnit.Pixel);
+                graph.Dispose();
                 System.IO.MemoryStream stream = new System.IO.MemoryStream();
                 copyImage.Save(stream, ImageFormat.Bmp);
+                copyImage.Dispose();
                 Clipboard.SetImage(Image.FromStream(stream));
                 // Pastes the image just placed on the clipboard into the chat input. This only
                 // happens when the form was given a ChatForm.
@@ -384,6 +391,8 @@ namespace FileSend {
             }
             var MaskBrush = new SolidBrush(Color.FromArgb(60, Color.Black));
             g.FillRegion(MaskBrush, reg);
+            MaskBrush.Dispose();
+            reg.Dispose();
         }
 
         private void PrintScreenForm_Load(object sender, System.EventArgs e) {

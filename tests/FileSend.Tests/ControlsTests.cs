@@ -76,5 +76,51 @@ namespace FileSend.Tests
             Assert.Equal(0, form.Top);
             form.Dispose();
         }
+
+        // J6: a list in details view, scrolled sideways, draws each cell under its column, and draws a row
+        // that has more cells than columns
+        [Fact]
+        public void DetailsViewDrawsCellsUnderTheirColumnsWhenScrolled()
+        {
+            Exception thrown = null;
+            ThreadExceptionEventHandler caught = delegate(object sender, ThreadExceptionEventArgs e) { thrown = e.Exception; };
+            Application.ThreadException += caught;
+            Form form = new Form();
+            form.StartPosition = FormStartPosition.Manual;
+            form.Bounds = new Rectangle(100, 100, 300, 200);
+            MyListView list = new MyListView();
+            list.View = View.Details;
+            list.Dock = DockStyle.Fill;
+            list.Columns.Add("名称", 200);
+            list.Columns.Add("端口", 200);
+            ListViewItem item = list.Items.Add("a");
+            item.SubItems.Add("WWWWWWWW");
+            item.SubItems.Add("more");
+            form.Controls.Add(list);
+            form.Show();
+            ((ScrollBar)typeof(ListView).GetField("h_scroll", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(list)).Value = 100;
+            list.Refresh();
+            Pump(300);
+            Application.ThreadException -= caught;
+            Assert.Null(thrown);
+
+            // the row as the list draws it over the native one (under Mono the native item view covers the
+            // list's own drawing on screen): scrolled by 100, the second column spans 100 to 300
+            Bitmap shot = new Bitmap(list.Width, list.Height);
+            using (Graphics g = Graphics.FromImage(shot))
+            {
+                typeof(MyListView).GetMethod("DrawListViewItem", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(list, new object[] { item, g });
+            }
+            bool text = false;
+            for (int x = 100; x < 190; x++)
+            {
+                for (int y = item.Bounds.Top; y < item.Bounds.Bottom; y++)
+                {
+                    text |= shot.GetPixel(x, y).GetBrightness() < 0.5f;
+                }
+            }
+            Assert.True(text);
+            form.Dispose();
+        }
     }
 }

@@ -1,7 +1,9 @@
 using System;
 using System.Drawing;
 using System.IO;
+using System.Net;
 using System.Reflection;
+using System.Threading;
 using System.Windows.Forms;
 using FileSend;
 using FileSend.Forms;
@@ -11,6 +13,8 @@ namespace FileSend.Tests
 {
     public class FormsTests
     {
+        private const BindingFlags Any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance;
+
         private static Control Find(Control parent, string name)
         {
             return parent.Controls.Find(name, true)[0];
@@ -79,6 +83,52 @@ namespace FileSend.Tests
             Assert.True(face.IsDisposed);
             Assert.False(btnFace.Checked);
             // the picture itself reaches rtbSend only on Windows: Mono's RichTextBox pastes no image
+        }
+
+        // J3: a message sent while a network thread waits on the chat window to show a received one goes out
+        // once that one is shown
+        [Fact]
+        public void SendWhileAReceivedMessageWaitsForTheWindow()
+        {
+            MainForm main = new MainForm();
+            main.MainSetting = new FileSendSetting();
+            IntPtr handle = main.Handle;
+            typeof(MainForm).GetMethod("StartTcpListen", Any).Invoke(main, null);
+            Directory.CreateDirectory(FileSendSetting.SettingFolderPath);
+            typeof(MainForm).GetMethod("CrateHistoryDatabase", Any).Invoke(main, null);
+            typeof(MainForm).GetMethod("OpenHistoryDatabase", Any).Invoke(main, null);
+            // the peer is this same program on loopback, listed as online under its own UID
+            UserNode peer = new UserNode(main);
+            peer.UID = main.MainSetting.UID;
+            peer.UserName = "自己";
+            peer.IP = IPAddress.Loopback;
+            peer.TcpPort = ((IPEndPoint)main.TCPListener.LocalEndpoint).Port;
+            main.htOnlineUsersList.Add(peer.UID, peer);
+            main.AddItemToList(peer);
+            peer.ShowChatForm(main);
+            ChatForm chat = peer.UserChatForm;
+            RichTextBox received = (RichTextBox)Find(chat, "rtbRecive");
+
+            Thread network = new Thread(delegate() { chat.PushMessageNode(new MessageNode("收到的消息", chat.Font, Color.Black)); });
+            network.IsBackground = true;
+            network.Start();
+            while (!chat.lockRevRTB) Thread.Sleep(10);
+            // a send that waits for ever is let go after five seconds, so that the test ends
+            ManualResetEvent sent = new ManualResetEvent(false);
+            bool stuck = false;
+            new Thread(delegate() { if (!sent.WaitOne(5000)) { stuck = true; chat.lockRevRTB = false; } }) { IsBackground = true }.Start();
+            Find(chat, "rtbSend").Text = "发出的消息";
+            typeof(ChatForm).GetMethod("btnSend_Click", Any).Invoke(chat, new object[] { null, EventArgs.Empty });
+            sent.Set();
+
+            Assert.False(stuck);
+            Assert.True(received.Text.IndexOf("收到的消息") >= 0 && received.Text.IndexOf("收到的消息") < received.Text.IndexOf("发出的消息"));
+            // the message comes back through the listener, as the peer's
+            for (DateTime end = DateTime.Now.AddSeconds(5); received.Text.IndexOf("发出的消息") == received.Text.LastIndexOf("发出的消息") && DateTime.Now < end; Thread.Sleep(10))
+            {
+                Application.DoEvents();
+            }
+            chat.Dispose();
         }
     }
 }

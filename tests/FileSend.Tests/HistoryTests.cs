@@ -1,6 +1,8 @@
 using System;
+using System.Data;
 using System.Drawing;
 using System.IO;
+using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
 using FileSend;
@@ -117,6 +119,56 @@ namespace FileSend.Tests
             Call(history, "btnSearch_Click", null, EventArgs.Empty);
             Assert.Contains("needle one", rtb.Text);
             Assert.DoesNotContain("needle two", rtb.Text);
+            history.Dispose();
+        }
+
+        [Fact]
+        public void PreviousAndNextAfterASearchKeepTheResults()
+        {
+            Write("PAGS000000000001", "Paged", 31, "found ");
+            HistoryForm history = OpenHistory();
+            history.SelectUser("PAGS000000000001", "陌生人");
+            RichTextBox rtb = (RichTextBox)history.Controls.Find("rtbChatHistory", true)[0];
+            ((ToolStripTextBox)Field(history, "txtSearchContent")).Text = "found 3";
+            Call(history, "btnSearch_Click", null, EventArgs.Empty);
+
+            Call(history, "btnNext_Click", null, EventArgs.Empty);
+            Call(history, "btnPre_Click", null, EventArgs.Empty);
+            Assert.Contains("found 30", rtb.Text);
+            Assert.DoesNotContain("found 29", rtb.Text);
+            history.Dispose();
+        }
+
+        // J5: a backup that cannot be written leaves the history open, and a backup after it is written whole
+        [Fact]
+        public void FailedBackupLeavesTheHistoryOpen()
+        {
+            HistoryForm history = OpenHistory();
+            string target = Path.Combine(Path.GetTempPath(), "no-such-folder-" + Guid.NewGuid().ToString("N"), "history.bak");
+            MethodInvoker save = null;
+            save = delegate
+            {
+                // the save dialog, typed into and confirmed as a user would
+                Form dialog = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.Text == "保存消息记录备份文件到" && f.Visible);
+                if (dialog == null)
+                {
+                    history.BeginInvoke(save);
+                    return;
+                }
+                object owner = dialog.GetType().GetField("owner", Any).GetValue(dialog);
+                ((ComboBox)typeof(FileDialog).GetField("fileNameComboBox", Any).GetValue(owner)).Text = target;
+                ((Button)typeof(FileDialog).GetField("openSaveButton", Any).GetValue(owner)).PerformClick();
+            };
+            history.BeginInvoke(save);
+
+            Assert.Throws<TargetInvocationException>(() => Call(history, "备份消息记录ToolStripMenuItem_Click", null, EventArgs.Empty));
+            Assert.Equal(ConnectionState.Open, main.cnnChatHistory.State);
+
+            target = Path.Combine(Path.GetTempPath(), "history-" + Guid.NewGuid().ToString("N") + ".bak");
+            history.BeginInvoke(save);
+            Call(history, "备份消息记录ToolStripMenuItem_Click", null, EventArgs.Empty);
+            Assert.NotEqual(0, new FileInfo(target).Length);
+            File.Delete(target);
             history.Dispose();
         }
 

@@ -6,6 +6,7 @@ using System.Net;
 using System.Reflection;
 using System.Windows.Forms;
 using FileSend;
+using FileSend.Forms;
 using FileSend.Threads;
 using Xunit;
 
@@ -68,6 +69,26 @@ namespace FileSend.Tests
             Assert.Equal(0, ShareScreenThread.GetConnectCount());
             main.MainSetting.ShareScreenSetting = FileSendSetting.ShareScreenMode.None;
             viewer.UserShareScreenForm.Dispose();
+        }
+
+        // J8: Escape in the viewer's window when it is not in full screen leaves it as it is
+        [Fact]
+        public void EscapeOutsideFullScreenKeepsTheView()
+        {
+            MainForm main = new MainForm();
+            UserNode sharer = new UserNode(main);
+            sharer.ItemInListView = new ListViewItem("共享者");
+            ShareScreenForm view = new ShareScreenForm(main, sharer);
+            view.Show();
+            Control pnlScreen = view.Controls.Find("pnlScreen", true)[0];
+            Rectangle form = view.Bounds;
+            Rectangle panel = pnlScreen.Bounds;
+
+            typeof(ShareScreenForm).GetMethod("ShareScreenForm_KeyDown", BindingFlags.NonPublic | BindingFlags.Instance)
+                .Invoke(view, new object[] { view, new KeyEventArgs(Keys.Escape) });
+            Assert.Equal(form, view.Bounds);
+            Assert.Equal(panel, pnlScreen.Bounds);
+            view.Dispose();
         }
     }
 }

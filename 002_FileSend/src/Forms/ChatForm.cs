@@ -414,7 +414,7 @@ namespace FileSend.Forms
                 return;
             }
             btnSend.Enabled = false;
-            while (lockRevRTB) Thread.Sleep(100);
+            while (lockRevRTB) { Application.DoEvents(); Thread.Sleep(100); }
             lockRevRTB = true;
             MessageNode newMN = new MessageNode(strMsg, rtbSend.Font, rtbSend.ForeColor);
             InsertText(string.Format("{0}  {1}", faForm.MainSetting.Name, DateTime.Now.ToLongTimeString()), this.Font, Color.DarkBlue);

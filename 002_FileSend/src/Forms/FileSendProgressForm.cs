@@ -43,12 +43,18 @@ namespace FileSend.Forms
             }
             else
             {
-                if (TotalLength > 0)
+                float TL, CL;
+                lock (this)
+                {
+                    TL = TotalLength;
+                    CL = CurrentLength;
+                }
+                if (TL > 0)
                 {
                     this.Show();
                     // Scales to the bar's 0 to 1000 range, so 250 of 1000 bytes gives 250; the
                     // TotalLength check above prevents dividing by zero.
-                    this.pbFileSendTotal.Value = Convert.ToInt32(CurrentLength * this.pbFileSendTotal.Maximum / TotalLength);
+                    this.pbFileSendTotal.Value = Convert.ToInt32(CL * this.pbFileSendTotal.Maximum / TL);
                 }
                 else
                     this.Hide();
@@ -82,8 +88,12 @@ namespace FileSend.Forms
                     }
                 }
                 
-                TotalLength = TL;
-                CurrentLength = CL;
+                // Both are set under one lock so the timer reads them from the same cycle.
+                lock (this)
+                {
+                    TotalLength = TL;
+                    CurrentLength = CL;
+                }
                 
                 Thread.Sleep(1000);
             }

@@ -1229,12 +1229,18 @@ namespace FileSend.Forms
 			lock(faForm.cnnChatHistory)
 			{
 				faForm.cnnChatHistory.Close();
-
-				Stream dest = dlg.OpenFile();
-				FileStream sourceFile = new FileStream(FileSendSetting.ChatHistoryFileName, FileMode.Open);
-				
-				SharedFunction.CompressFile(sourceFile, dest);
-				faForm.cnnChatHistory.Open();
+				try
+				{
+					using(Stream dest = dlg.OpenFile())
+					using(FileStream sourceFile = new FileStream(FileSendSetting.ChatHistoryFileName, FileMode.Open))
+					{
+						SharedFunction.CompressFile(sourceFile, dest);
+					}
+				}
+				finally
+				{
+					faForm.cnnChatHistory.Open();
+				}
 			}
 		}
 
@@ -1359,7 +1365,7 @@ namespace FileSend.Forms
 
 				rtbChatHistory.Clear();
 				cbPages.Items.Clear();
-				lblCurrentPage.Text = "";
+				lblCurrentPage.Text = "0";
 				lblPages.Text = "";
 				
 				gbChatHistory.Text = string.Format("搜索'{0}'的结果", txtSearchContent.Text.Trim());

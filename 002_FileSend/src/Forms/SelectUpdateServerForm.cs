@@ -70,7 +70,7 @@ namespace FileSend.Forms
                 ChangeListViewItemText( MyServerLvi, OnlineVersion.ToString(), 2);
                 if (new Version(Application.ProductVersion) >= OnlineVersion)
                 {
-                    MyServerLvi.ForeColor = Color.DarkGray;
+                    this.Invoke(new MethodInvoker(delegate { MyServerLvi.ForeColor = Color.DarkGray; }));
                 }
 
             }

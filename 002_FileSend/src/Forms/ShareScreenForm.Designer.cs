@@ -51,6 +51,10 @@ namespace FileSend.Forms
 			}
 			set
 			{
+				if (this._IsFullScreen == value)
+				{
+					return;
+				}
 				this._IsFullScreen = value;
 				if (this.IsFullScreen)
 				{
@@ -111,7 +115,7 @@ namespace FileSend.Forms
 
 		private void _HandleScreenNode(ShareScreenThread.ScreenNode newSN)
 		{
-			Graphics.FromImage(newSN.screenImage);
+			Graphics.FromImage(newSN.screenImage).Dispose();
 			this.pbScreen.Image = newSN.screenImage;
 			this.LastRevImageTime = DateTime.Now;
 		}

@@ -156,7 +156,10 @@ namespace FileSend.MyControls
         {
             // This overload draws on a new Graphics from CreateGraphics, so it ignores the border
             // translation and clip set up in WndProc.
-            this.DrawHighLightRect(item, this.CreateGraphics(), this.Parent.BackColor, false);
+            using (Graphics g = this.CreateGraphics())
+            {
+                this.DrawHighLightRect(item, g, this.Parent.BackColor, false);
+            }
         }
 
         /// <summary>
@@ -207,6 +210,7 @@ namespace FileSend.MyControls
 
             brush.Dispose();
             pen.Dispose();
+            region.Dispose();
         }
         #endregion
 
@@ -220,8 +224,8 @@ namespace FileSend.MyControls
             {
                 case 0x0F:    //WM_PAINT
                 case 0x0133:  //WM_CTLCOLOREDIT      
+                    using (Graphics g = this.CreateGraphics())
                     {
-                        Graphics g = this.CreateGraphics();
 
                         //当调用自定义绘图时，不能自动绘制边框。
                         if (this.BorderStyle == BorderStyle.FixedSingle)
@@ -289,6 +293,7 @@ namespace FileSend.MyControls
             // Filling with the control back colour covers the natively drawn item before it is
             // redrawn here.
             g.FillRectangle(brush, new Rectangle(newLvi.Bounds.Left, newLvi.Bounds.Top, newLvi.Bounds.Width, newLvi.Bounds.Height));
+            brush.Dispose();
 
             //绘制图标
             int leftMargin = 0;
@@ -440,13 +445,14 @@ namespace FileSend.MyControls
 
                     //记录前面各列的宽度
                     float totalColWidth = this.Columns[0].Width;
-                    // Details columns are placed from the running sum of earlier column widths;
-                    // this expects at least as many columns as sub-items.
-                    for (int i = 1; i <= newLvi.SubItems.Count - 1; i++)
+                    // Details columns are placed from the running sum of earlier column widths,
+                    // shifted by the item's left edge when scrolled; sub-items past the last
+                    // column are not drawn.
+                    for (int i = 1; i <= newLvi.SubItems.Count - 1 && i < this.Columns.Count; i++)
                     {
                         rect4 = new RectangleF
                             (
-            totalColWidth + leftMargin,
+            newLvi.Bounds.Left + totalColWidth + leftMargin,
             newLvi.Bounds.Top,
             (this.Columns[i].Width - leftMargin),
             newLvi.Bounds.Height
@@ -460,7 +466,7 @@ namespace FileSend.MyControls
             SolidBrush subBrush = new SolidBrush(newLvi.ForeColor);
 
             //绘制子项文本
-            for (int i = 0; i <= newLvi.SubItems.Count - 1; i++)
+            for (int i = 0; i <= drawRect.Count - 1; i++)
             {
                 ListViewItem.ListViewSubItem subItem = newLvi.SubItems[i];
                 // In Details view every cell uses the item's fore colour; in other views each
@@ -482,6 +488,7 @@ namespace FileSend.MyControls
                 }
 
                 g.DrawString(subItem.Text, newLvi.Font, subBrush, drawRect[i], format);
+                format.Dispose();
 
                 // Views other than Tile and Details show only the item's main text, so the loop
                 // ends after the first sub-item.
@@ -491,6 +498,7 @@ namespace FileSend.MyControls
                     break;//没有显示子项
                 }
             }
+            subBrush.Dispose();
 
             //高亮画点选中的项圆角矩形框
             if (newLvi.Selected)

@@ -187,6 +187,8 @@ namespace FileSend.MyControls
             //还原
             graphics.ResetClip();
             graphics.ResetTransform();
+            rectRegion.Dispose();
+            boundRegion.Dispose();
             #endregion
             #region 绘制滑块
             //Get The Area of the Slider
@@ -218,6 +220,9 @@ namespace FileSend.MyControls
                 System.Drawing.Color.FromArgb(200, System.Drawing.Color.White), System.Drawing.Color.FromArgb(100, resultColor),
                 System.Drawing.Drawing2D.LinearGradientMode.Vertical);
             graphics.FillPath(brush, path);
+            brush.Dispose();
+            pen.Dispose();
+            path.Dispose();
             #endregion
         }
 
