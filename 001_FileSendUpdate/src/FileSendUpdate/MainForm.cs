@@ -192,9 +192,9 @@ namespace FileSendUpdate
                 Environment.Exit(0);
                 return;
             }
-            string sful = File.ReadAllText(sArg, System.Text.Encoding.Default);
+            string sXml = File.ReadAllText(sArg, System.Text.Encoding.Default);
             Object obj;
-            SharedFunction.XmlTryParse(sful, typeof(UpdateInfo), true, out obj);
+            SharedFunction.XmlTryParse(sXml, typeof(UpdateInfo), true, out obj);
             if (obj == null)
             {
                 MessageBox.Show("参数文件错误。");
@@ -301,7 +301,6 @@ namespace FileSendUpdate
             HttpWebResponse httpResponse = null;
             List<Cookie> cookies = new List<Cookie>();
             Uri httpUri = new Uri(url);
-            int httpReqCount = 0;
 
             httpRequest = (HttpWebRequest)WebRequest.Create(httpUri);
 
@@ -487,7 +486,7 @@ namespace FileSendUpdate
 
                 string baseUrlPath = MyUpdateInfo.UpdateFileBaseUrl;
                 //更新文件
-                for (int count1 = 0; count1 <= sArr.Count - 1; count1++)
+                for (int fileIndex = 0; fileIndex <= sArr.Count - 1; fileIndex++)
                 {
                     string fileName = null;
                     string relativeName = null;
@@ -495,12 +494,12 @@ namespace FileSendUpdate
                     string fileUrl = null;
                     FileTypeEnum fileType = FileTypeEnum.CheckWrite;
 
-                    fileName = sArr[count1];
+                    fileName = sArr[fileIndex];
                     relativeName = fileName.Substring(0, fileName.Length - 2).Trim();
                     newFileName = GetPathInAppFolder(MyUpdateInfo.AppFolderName, relativeName);
                     fileType = (FileTypeEnum)int.Parse(fileName.Substring(fileName.Length - 1).Trim());
                     fileUrl = baseUrlPath + relativeName.Replace(@"\", @"/");
-                    DisplayTotalPercent(count1 + 1, sArr.Count);
+                    DisplayTotalPercent(fileIndex + 1, sArr.Count);
                     
                     PushResult(String.Format("检查组件 {0} 中...", relativeName));
                     try
@@ -565,7 +564,7 @@ namespace FileSendUpdate
 
 
                 PushResult("升级成功完成,启动小驴快运中...");
-                Thread.Sleep(bufferSize);
+                Thread.Sleep(1000);
             }
             catch (Exception ex)
             {
@@ -591,9 +590,9 @@ namespace FileSendUpdate
                 NetworkStream reciveStream = clientSocket.GetStream();
                 SharedFunction.TcpSendObject("Update", reciveStream);
 
-                string sful = (string)SharedFunction.TcpRevObject(reciveStream);
+                string sXml = (string)SharedFunction.TcpRevObject(reciveStream);
                 Object obj;
-                if (!SharedFunction.XmlTryParse(sful, typeof(List<FileNode>), false, out obj))
+                if (!SharedFunction.XmlTryParse(sXml, typeof(List<FileNode>), false, out obj))
                 {
                     PushMessageBox("获取更新文件列表失败。", this.Text, MessageBoxButtons.OK, MessageBoxIcon.Warning);
                     Application.Exit();
@@ -650,7 +649,7 @@ namespace FileSendUpdate
                     catch(Exception ex)
                     {
                         //接收中途出错时流中还留有该文件未读的数据,不能接着接收后面的文件
-                        if ((int)revFileNode.StartPosition == (int)FileTypeEnum.CheckWrite && isRevFileRead)
+                        if ((FileTypeEnum)revFileNode.StartPosition == FileTypeEnum.CheckWrite && isRevFileRead)
                         {
                             continue;
                         }
@@ -663,7 +662,7 @@ namespace FileSendUpdate
                 
                 
                 PushResult("升级成功完成,启动小驴快运中...");
-                Thread.Sleep(bufferSize);
+                Thread.Sleep(1000);
             }
             catch (Exception ex)
             {

@@ -36,7 +36,7 @@ namespace FileSendUpdate
                {
                    string str = System.Text.Encoding.Default.GetString(bytes);
                    xd.LoadXml(str);
-                   if (IsCheckTypeName && objType.Name.ToString().ToUpper() != xd.DocumentElement.Name.ToUpper())
+                   if (IsCheckTypeName && objType.Name.ToUpper() != xd.DocumentElement.Name.ToUpper())
                    {
                        rtnObj = null;
                        return false;
@@ -44,8 +44,7 @@ namespace FileSendUpdate
 
                    XmlSerializer xmlser = new XmlSerializer(objType);
                    MemoryStream rms = new MemoryStream(bytes);
-                   Object o = xmlser.Deserialize(rms);
-                   rtnObj = o;
+                   rtnObj = xmlser.Deserialize(rms);
                }
                if (rtnObj != null)
                {
@@ -360,8 +359,7 @@ namespace FileSendUpdate
                BinaryFormatter formatter = new BinaryFormatter();
                formatter.Binder = new NetworkBinder();
                ms.Position = 0;
-               System.Object o = formatter.Deserialize(ms);
-               return o;
+               return formatter.Deserialize(ms);
            }
            catch { return null; }
        }
@@ -416,7 +414,7 @@ namespace FileSendUpdate
                {
                    bytesRead = ss.Read(Buffer, 0, bufferSize);
                    sendStream.Write(Buffer, 0, Convert.ToInt32(bytesRead));
-               } while (bytesRead == 1000);
+               } while (bytesRead == bufferSize);
                
 
                bytesRead = sendStream.ReadByte();

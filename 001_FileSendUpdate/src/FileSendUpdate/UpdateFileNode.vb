@@ -38,12 +38,12 @@ Namespace FileSendUpdate
             End If
         End If
         Extension = fi.Extension
-        Attributes = CType(fi.Attributes, FileAttributes)
+        Attributes = fi.Attributes
         FileType = eFileType
         UpdatePath = sUpdatePath
         ' Only OverWrite files get a checksum. MD5 stays Nothing for other types.
         If FileType = UpdateFileNode.FileTypeEnum.OverWrite Then
-            MD5 = frmFileSendUpdate.GetFileMD5(fi.FullName)
+            MD5 = MainForm.GetFileMD5(fi.FullName)
         End If
 
     End Sub
