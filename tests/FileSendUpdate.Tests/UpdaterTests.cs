@@ -32,7 +32,7 @@ namespace FileSendUpdate.Tests
             return dir;
         }
 
-        // U2: the file list's types 0/1/2 and a .gz; the running app ends, the XML goes, the app is restarted with -DEL.
+        // The file list's types 0/1/2 and a .gz; the running app ends, the XML goes, the app is restarted with -DEL.
         [Fact]
         public void OnlineUpdateFromFileListUrl()
         {
@@ -86,7 +86,7 @@ namespace FileSendUpdate.Tests
             }
         }
 
-        // U2: a server that sends no Content-Length (the length is -1): the file is read to the end of the answer.
+        // A server that sends no Content-Length (the length is -1): the file is read to the end of the answer.
         [Fact]
         public void OnlineFileWithoutContentLengthIsDownloaded()
         {
@@ -127,7 +127,7 @@ namespace FileSendUpdate.Tests
             catch (SocketException) { return false; }
         }
 
-        // U3: each bad argument shows its own message box (seen through mono's call trace); OK ends the program.
+        // Each bad argument shows its own message box (seen through mono's call trace); OK ends the program.
         [Theory]
         [InlineData(null, "参数个数错误。")]
         [InlineData("missing", "参数文件未找到。")]
@@ -156,7 +156,7 @@ namespace FileSendUpdate.Tests
             Assert.Equal(0, p.ExitCode);
         }
 
-        // U1: a peer as FileSend serves the command "Update": the file list (FileNode XML as a BinaryFormatter string),
+        // A peer as FileSend serves the command "Update": the file list (FileNode XML as a BinaryFormatter string),
         // then each file ("\name type length content": the list announces length, the peer sends content), types 0 and 1
         // only when the updater answers 1; then it closes. With cutList it closes halfway through the list.
         static IPEndPoint Peer(bool cutList, params string[] files)
@@ -216,7 +216,7 @@ namespace FileSendUpdate.Tests
             return shown.Result;
         }
 
-        // U1: a peer that closes before all it announced has come: the updater reports the failure instead of waiting forever.
+        // A peer that closes before all it announced has come: the updater reports the failure instead of waiting forever.
         [Theory]
         [InlineData(true)]
         [InlineData(false)]
@@ -227,7 +227,7 @@ namespace FileSendUpdate.Tests
             Assert.False(File.Exists(Path.Combine(app, "FileSend.exe")));
         }
 
-        // U1: a file of type 1 that cannot be written after it was asked for (its folder is a file here) ends the update;
+        // A file of type 1 that cannot be written after it was asked for (its folder is a file here) ends the update;
         // the files after it are not filled with its bytes.
         [Fact]
         public void PeerFileThatCannotBeWrittenDoesNotShiftTheFollowingFiles()
@@ -239,7 +239,7 @@ namespace FileSendUpdate.Tests
             Assert.False(File.Exists(Path.Combine(app, "FileSend.exe")));
         }
 
-        // U1: of a peer's bytes only a string (the file list's XML) is read back; no object of another type is built.
+        // Of a peer's bytes only a string (the file list's XML) is read back; no object of another type is built.
         [Fact]
         public void OnlyAStringIsReadFromAPeer()
         {
