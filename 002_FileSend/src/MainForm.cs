@@ -1168,25 +1168,25 @@ namespace FileSend
                 }
                 else if (RestObj is ChatForm.VideoData)
                 {//视频帧数据
-                    ChatForm.VideoData oTest = (ChatForm.VideoData)RestObj;
-                    if (htOnlineUsersList.ContainsKey(oTest.UID))
+                    ChatForm.VideoData videoData = (ChatForm.VideoData)RestObj;
+                    if (htOnlineUsersList.ContainsKey(videoData.UID))
                     {
-                        tmpUN = (UserNode)htOnlineUsersList[oTest.UID];
+                        tmpUN = (UserNode)htOnlineUsersList[videoData.UID];
                         if (IPOfConn.Equals(tmpUN.IP) && SharedFunction.IsFormExist(tmpUN.UserChatForm))
                         {
-                            tmpUN.UserChatForm.PushVideo(oTest);
+                            tmpUN.UserChatForm.PushVideo(videoData);
                         }
                     }
                 }
                 else if (RestObj is ChatForm.AudioData)
                 {//音频帧数据
-                    ChatForm.AudioData oTest = (ChatForm.AudioData)RestObj;
-                    if (htOnlineUsersList.ContainsKey(oTest.UID))
+                    ChatForm.AudioData audioData = (ChatForm.AudioData)RestObj;
+                    if (htOnlineUsersList.ContainsKey(audioData.UID))
                     {
-                        tmpUN = (UserNode)htOnlineUsersList[oTest.UID];
+                        tmpUN = (UserNode)htOnlineUsersList[audioData.UID];
                         if (IPOfConn.Equals(tmpUN.IP) && SharedFunction.IsFormExist(tmpUN.UserChatForm))
                         {
-                            tmpUN.UserChatForm.PushAudio(oTest);
+                            tmpUN.UserChatForm.PushAudio(audioData);
                         }
                     }
                 }
@@ -1195,11 +1195,11 @@ namespace FileSend
                     ShareScreenThread.ScreenNode sNode = (ShareScreenThread.ScreenNode)RestObj;
                     if (this.htOnlineUsersList.ContainsKey(sNode.SourceUID))
                     {
-                        Hashtable nNewhtGroup = new Hashtable();
-                        ShareScreenThread.RebuildGroup(nNewhtGroup, sNode.remoteEPGroup, sNode.SendXNode);
-                        foreach (IPEndPoint ep in nNewhtGroup.Keys)
+                        Hashtable htGroup = new Hashtable();
+                        ShareScreenThread.RebuildGroup(htGroup, sNode.remoteEPGroup, sNode.SendXNode);
+                        foreach (IPEndPoint ep in htGroup.Keys)
                         {
-                            List<IPEndPoint> eplist = (List<IPEndPoint>)nNewhtGroup[ep];
+                            List<IPEndPoint> eplist = (List<IPEndPoint>)htGroup[ep];
                             sNode.remoteEPGroup = eplist;
                             SharedFunction.TcpSendObject(sNode, ep);
                         }
@@ -1255,9 +1255,9 @@ namespace FileSend
                          }
                         try
                         {
-                            string strtemp1 = CommandParts[2];
-                            string strtemp2 = SharedFunction.GetImageHash(MainSetting.UserImage);
-                            if (Math.Abs(int.Parse(strtemp1) - int.Parse(strtemp2)) > 100)
+                            string remoteHash = CommandParts[2];
+                            string selfHash = SharedFunction.GetImageHash(MainSetting.UserImage);
+                            if (Math.Abs(int.Parse(remoteHash) - int.Parse(selfHash)) > 100)
                             {
                                 SendSelfHeadIcon(new IPEndPoint(IPOfConn, Port));
                             }
@@ -2277,7 +2277,7 @@ namespace FileSend
                     List<UserNode> htListAfterInit = (List<UserNode>)rtnObj;
                     for (int i = 0; i <= htListAfterInit.Count - 1; i++)
                     {
-                        UserNode tmpUN = (UserNode)htListAfterInit[i];
+                        UserNode tmpUN = htListAfterInit[i];
                         tmpUN.faForm = this;
                         #region 读入头像
                         string ImageFileName = tmpUN.UserImageFileName;
@@ -2377,7 +2377,6 @@ namespace FileSend
             }
             string strSQL;
             int nodeCount;
-            Object oResult;
             lock(this.cnnChatHistory)
             {
                 strSQL = "SELECT COUNT(*) FROM Users WHERE UID=?";
@@ -2401,8 +2400,7 @@ namespace FileSend
                 cmdChatHistory.Parameters.AddWithValue("@UID", UID ?? string.Empty);
                 cmdChatHistory.Parameters.AddWithValue("@Type", IsRemote);
                 cmdChatHistory.Parameters.AddWithValue("@Time", newDateTime.ToString());
-                oResult = cmdChatHistory.ExecuteScalar();
-                nodeCount = (int)oResult;
+                nodeCount = (int)(cmdChatHistory.ExecuteScalar());
                 if (nodeCount != 0)
                 {
                     cmdChatHistory.Parameters.Clear();

@@ -63,8 +63,8 @@ namespace FileSend {
         public Point LeftTopPoint;
         //截图的右下角坐标
         public Point RightBottomPoint;
-        private Point h;
-        private int hX, hY;
+        private Point mouseDownPoint;
+        private int lastMouseX, lastMouseY;
         private Point OldLeftTopPoint;
         private Point OldRightBottomPoint;
         /// <summary>
@@ -182,7 +182,7 @@ namespace FileSend {
                         RightBottomPoint.X = e.X + 1;
                         RightBottomPoint.Y = e.Y + 1;
                     }
-                    h = e.Location;
+                    mouseDownPoint = e.Location;
                 }
                 break;
             }
@@ -198,10 +198,10 @@ namespace FileSend {
                     // The cursor chosen while hovering, in the default branch below, is the drag
                     // mode. It is not re-evaluated while the left button is held.
                     if (this.Cursor == Cursors.SizeAll) {
-                        this.LeftTopPoint.X += e.X - this.hX;
-                        this.LeftTopPoint.Y += e.Y - this.hY;
-                        this.RightBottomPoint.X += e.X - this.hX;
-                        this.RightBottomPoint.Y += e.Y - this.hY;
+                        this.LeftTopPoint.X += e.X - this.lastMouseX;
+                        this.LeftTopPoint.Y += e.Y - this.lastMouseY;
+                        this.RightBottomPoint.X += e.X - this.lastMouseX;
+                        this.RightBottomPoint.Y += e.Y - this.lastMouseY;
                     } else if (this.Cursor == Cursors.Cross) {
                         RightBottomPoint = e.Location;
                     } else if (this.Cursor == Cursors.Default) {
@@ -299,8 +299,8 @@ namespace FileSend {
             // These values are recorded after every move, so a SizeAll drag shifts both corners by
             // only the distance since the previous move event. This keeps the selection size
             // fixed.
-            this.hX = e.X;
-            this.hY = e.Y;
+            this.lastMouseX = e.X;
+            this.lastMouseY = e.Y;
         }
 
         private void PrintScreenForm_MouseUp(object sender, MouseEventArgs e) {

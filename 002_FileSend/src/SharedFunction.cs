@@ -427,8 +427,7 @@ namespace FileSend
             //闭合曲线
             GraphicPath.CloseAllFigures();
 
-            Region objRegion = new Region(GraphicPath);
-            return objRegion;
+            return new Region(GraphicPath);
         }
 
         /// <summary>
@@ -501,8 +500,7 @@ namespace FileSend
         public static string GetStringMD5(string srcString)
         {
             System.Security.Cryptography.MD5CryptoServiceProvider MD5 = new System.Security.Cryptography.MD5CryptoServiceProvider();
-            string rString = BitConverter.ToString(MD5.ComputeHash(Encoding.Default.GetBytes(srcString))).Replace("-", "");
-            return rString;
+            return BitConverter.ToString(MD5.ComputeHash(Encoding.Default.GetBytes(srcString))).Replace("-", "");
         }
 
         /// <summary>
@@ -597,18 +595,18 @@ namespace FileSend
         /// <returns>硬盘ID</returns>
         public static string GetHardDiskID()
         {
-            string cpuInfo = string.Empty;
-            System.Management.ManagementClass cpuID = new System.Management.ManagementClass("Win32_DiskDrive");
-            System.Management.ManagementObjectCollection cpuCol = cpuID.GetInstances();
-            foreach (System.Management.ManagementObject mo in cpuCol)
+            string diskInfo = string.Empty;
+            System.Management.ManagementClass diskClass = new System.Management.ManagementClass("Win32_DiskDrive");
+            System.Management.ManagementObjectCollection diskCol = diskClass.GetInstances();
+            foreach (System.Management.ManagementObject mo in diskCol)
             {
-                cpuInfo = mo.Properties["Signature"].Value.ToString();
-                if (cpuInfo != "0")
+                diskInfo = mo.Properties["Signature"].Value.ToString();
+                if (diskInfo != "0")
                 {
                     break;
                 }
             }
-            return cpuInfo;
+            return diskInfo;
         }
 
         /// <summary>
@@ -624,7 +622,7 @@ namespace FileSend
             {
                 if ((bool)mo["IPEnabled"] == true)
                 {
-                    mac += mo["MacAddress"].ToString().Replace(":", "").ToString();
+                    mac += mo["MacAddress"].ToString().Replace(":", "");
                 }
             }
             return mac;
@@ -769,9 +767,9 @@ namespace FileSend
                 do
                 {
                     iByteRecv = sendMS.Read(sendDataBytes, 0, bufferSize);
-                    sendStream.Write(sendDataBytes, 0, Convert.ToInt32(iByteRecv));
+                    sendStream.Write(sendDataBytes, 0, iByteRecv);
                 }
-                while (iByteRecv == 1000);
+                while (iByteRecv == bufferSize);
                 iByteRecv = sendStream.ReadByte();
                 if (iByteRecv == 1)
                 {
@@ -914,7 +912,7 @@ namespace FileSend
                     {
                         //这里判断未完成正式接受的数据的大小，如果小于一个缓冲区 则分配以小的数据块，这样能够保证正常接受
 
-                        if ((revFileSize - dFile.Position) < 1000)
+                        if ((revFileSize - dFile.Position) < bufferSize)
                         {
                             iBytesRead = reciveStream.Read(readFileBytes, 0, Convert.ToInt32(revFileSize - dFile.Position));
                         }
@@ -1031,7 +1029,7 @@ namespace FileSend
 
                     if (IsCheckTypeName)
                     {
-                        if (objType.Name.ToString().ToUpper() != xd.DocumentElement.Name.ToUpper())
+                        if (objType.Name.ToUpper() != xd.DocumentElement.Name.ToUpper())
                         {
                             rtnObj = null;
                             return false;
@@ -1043,8 +1041,7 @@ namespace FileSend
                     XmlReaderSettings readerSettings = new XmlReaderSettings();
                     readerSettings.DtdProcessing = DtdProcessing.Prohibit;
                     readerSettings.XmlResolver = null;
-                    object rtnObj2 = serializer.Deserialize(XmlReader.Create(ms, readerSettings));
-                    rtnObj = rtnObj2;
+                    rtnObj = serializer.Deserialize(XmlReader.Create(ms, readerSettings));
                 }
 
                 if (rtnObj == null)
@@ -1329,8 +1326,8 @@ namespace FileSend
             float deep2 = 1 * deep;
             float deep3 = 0.9f * deep;
             float deep4 = 1.2f * deep;
-            int p1 = 1;
-            int p2 = 0x4;
+            int penWidth = 1;
+            int cornerSize = 4;
             Rectangle rect;
             System.Drawing.Drawing2D.LinearGradientBrush brush;
             rect = new Rectangle(0, 0, ButtonRect.Width, (Convert.ToInt32((float)(ButtonRect.Height / 2.0)) + 1));
@@ -1340,15 +1337,15 @@ namespace FileSend
             brush = new System.Drawing.Drawing2D.LinearGradientBrush(rect, GetDeeperColor(BackColor, deep3), GetDeeperColor(BackColor, deep4), System.Drawing.Drawing2D.LinearGradientMode.Vertical);
             graphics.FillRectangle(brush, brush.Rectangle);
             brush.Dispose();
-            Pen pen = new Pen(GetDeeperColor(BackColor, 0.9f), p1);
+            Pen pen = new Pen(GetDeeperColor(BackColor, 0.9f), penWidth);
             rect = new Rectangle(0, 0, ButtonRect.Width - 2, ButtonRect.Height - 2);
             graphics.DrawRectangle(pen, rect);
-            graphics.DrawArc(pen, 0, 0, p2, p2, -180, 90);
-            graphics.DrawArc(pen, ((ButtonRect.Width - p2) - 2), 0, p2, p2, -90, 90);
+            graphics.DrawArc(pen, 0, 0, cornerSize, cornerSize, -180, 90);
+            graphics.DrawArc(pen, ((ButtonRect.Width - cornerSize) - 2), 0, cornerSize, cornerSize, -90, 90);
             checked {
-                graphics.DrawArc(pen, ((ButtonRect.Width - p2) - 2), ((ButtonRect.Height - p2) - 2), p2, p2, 0, 90);
+                graphics.DrawArc(pen, ((ButtonRect.Width - cornerSize) - 2), ((ButtonRect.Height - cornerSize) - 2), cornerSize, cornerSize, 0, 90);
             }
-            graphics.DrawArc(pen, 0, ((ButtonRect.Height - p2) - 2), p2, p2, 90, 90);
+            graphics.DrawArc(pen, 0, ((ButtonRect.Height - cornerSize) - 2), cornerSize, cornerSize, 90, 90);
             pen.Dispose();
         }
 
@@ -1741,8 +1738,8 @@ namespace FileSend
                 hIcon = IntPtr.Zero;
                 hIcon2 = IntPtr.Zero;
                 Icon icon = null;
-                string VIcon = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.System), "shell32.dll");
-                UnsafeNativeMethods.ExtractIcon(VIcon, 0, ref hIcon, ref hIcon2, 1);
+                string shell32Path = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.System), "shell32.dll");
+                UnsafeNativeMethods.ExtractIcon(shell32Path, 0, ref hIcon, ref hIcon2, 1);
                 icon = Icon.FromHandle(hIcon);
                 string extname = Path.GetExtension(fileName);
                 try
@@ -1751,7 +1748,7 @@ namespace FileSend
                     {
                         if (extname.ToUpper() == ".EXE")
                         {
-                            fileName = VIcon;
+                            fileName = shell32Path;
                             iconIndex = 2;
                         }
                         else
@@ -1805,8 +1802,8 @@ namespace FileSend
                 hIcon = IntPtr.Zero;
                 hIcon2 = IntPtr.Zero;
                 Icon icon = null;
-                string VIcon = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.System), "shell32.dll");
-                UnsafeNativeMethods.ExtractIcon(VIcon, 0, ref hIcon, ref hIcon2, 1);
+                string shell32Path = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.System), "shell32.dll");
+                UnsafeNativeMethods.ExtractIcon(shell32Path, 0, ref hIcon, ref hIcon2, 1);
                 icon = Icon.FromHandle(hIcon);
                 string extname = Path.GetExtension(fileName);
                 try
@@ -1815,7 +1812,7 @@ namespace FileSend
                     {
                         if (extname.ToUpper() == ".EXE")
                         {
-                            fileName = VIcon;
+                            fileName = shell32Path;
                             iconIndex = 2;
                         }
                         else
@@ -1868,8 +1865,8 @@ namespace FileSend
                 hIcon = IntPtr.Zero;
                 hIcon2 = IntPtr.Zero;
                 Icon icon = null;
-                string VIcon = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.System), "shell32.dll");
-                UnsafeNativeMethods.ExtractIcon(VIcon, 3, ref hIcon, ref hIcon2, 1);
+                string shell32Path = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.System), "shell32.dll");
+                UnsafeNativeMethods.ExtractIcon(shell32Path, 3, ref hIcon, ref hIcon2, 1);
                 icon = Icon.FromHandle(hIcon);
                 return icon.ToBitmap();
             }
@@ -1892,8 +1889,8 @@ namespace FileSend
                 hIcon = IntPtr.Zero;
                 hIcon2 = IntPtr.Zero;
                 Icon icon = null;
-                string VIcon = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.System), "shell32.dll");
-                UnsafeNativeMethods.ExtractIcon(VIcon, 3, ref hIcon, ref hIcon2, 1);
+                string shell32Path = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.System), "shell32.dll");
+                UnsafeNativeMethods.ExtractIcon(shell32Path, 3, ref hIcon, ref hIcon2, 1);
                 icon = Icon.FromHandle(hIcon2);
                 return icon.ToBitmap();
             }
@@ -1912,7 +1909,7 @@ namespace FileSend
         public static string getFileLengthLevel(long fileLength, int pointPostion)
         {
             string fileLengthStr = "";
-            float fileLeng = (float)Convert.ToSingle(fileLength);
+            float fileLeng = Convert.ToSingle(fileLength);
             if (fileLength < 0)
             {
                 fileLengthStr = "未知";
