@@ -293,7 +293,7 @@ namespace FileSend.Forms
             if (显示消息记录ToolStripMenuItem.Checked)
             {
                 OleDbCommand cmdHistory = new OleDbCommand("SELECT * FROM ChatHistory WHERE UID=? ORDER BY Time DESC", faForm.cmdChatHistory.Connection);
-                cmdHistory.Parameters.AddWithValue("@UID", ((object)faUserNode.UID) ?? string.Empty);
+                cmdHistory.Parameters.AddWithValue("@UID", faUserNode.UID ?? string.Empty);
                 OleDbDataAdapter odda = new OleDbDataAdapter(cmdHistory);
                 DataSet ds = new DataSet();
                 odda.Fill(ds, 0, 10, "newTable");
@@ -609,7 +609,7 @@ namespace FileSend.Forms
             if (faUserNode.ChatFontBold) btnFontBold_Click(btnFontBold, null);
             if (faUserNode.ChatFontItalic) btnFontItalic_Click(btnFontItalic, null);
             if (faUserNode.ChatFontUnderline) btnFontUnderline_Click(btnFontUnderline, null);
-            rtbSend.ForeColor = Color.FromArgb((int)faUserNode.ChatFontColorR, (int)faUserNode.ChatFontColorG, (int)faUserNode.ChatFontColorB);
+            rtbSend.ForeColor = Color.FromArgb(faUserNode.ChatFontColorR, faUserNode.ChatFontColorG, faUserNode.ChatFontColorB);
             if (faUserNode.ChatFormLeft == -1 && faUserNode.ChatFormTop == -1)
             {
                 SharedFunction.SetRandomFormLocation(this);
@@ -744,7 +744,6 @@ namespace FileSend.Forms
         }
         public void InsertImage(Image newImage)
         {
-            int s = rtbRecive.Text.Length;
             rtbRecive.SelectionStart = rtbRecive.Text.Length;
             RichTextBox rtbTemp = new RichTextBox();
             rtbTemp.Paste();
@@ -1544,7 +1543,7 @@ namespace FileSend.Forms
         private ListViewItem _AddToListView(ListView newLv, string Key, string Text, int imageIndex, long Length)
         {
             ListViewItem sysItem = newLv.Items.Add(Key, Text, 0);
-            sysItem.SubItems.Add(string.Format("{0}", SharedFunction.getFileLengthLevel(Length, 2)), Color.DarkGray, Color.Transparent, sysItem.Font);
+            sysItem.SubItems.Add(SharedFunction.getFileLengthLevel(Length, 2), Color.DarkGray, Color.Transparent, sysItem.Font);
             sysItem.SubItems.Add("等待接收", Color.DarkGray, Color.Transparent, sysItem.Font);
             if (imageIndex == 0)
             {
@@ -1664,7 +1663,7 @@ namespace FileSend.Forms
             string tmpSaveFolderPath = cbSaveFolder.Text.Trim();
             if (!Path.IsPathRooted(tmpSaveFolderPath))
             {
-                MessageBox.Show(string.Format("请输入绝对路径！"), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning);
+                MessageBox.Show("请输入绝对路径！", Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning);
                 return;
             }
             if (!Directory.Exists(tmpSaveFolderPath))

@@ -18,10 +18,6 @@ namespace FileSend.Forms
 	/// </summary>
 	public class HistoryForm : MyForm
 	{
-		/// <summary>
-		/// This is also the height of the toolbar buttons in InitializeComponent, so changing the
-		/// page size resizes those buttons too.
-		/// </summary>
 		private const int ChatPageSize = 30;
 		private MainForm faForm;
 		/// <summary>
@@ -470,7 +466,7 @@ namespace FileSend.Forms
 			this.btnGuideAndExport.ImageScaling = System.Windows.Forms.ToolStripItemImageScaling.None;
 			this.btnGuideAndExport.ImageTransparentColor = System.Drawing.Color.Magenta;
 			this.btnGuideAndExport.Name = "btnGuideAndExport";
-			this.btnGuideAndExport.Size = new System.Drawing.Size(120, ChatPageSize);
+			this.btnGuideAndExport.Size = new System.Drawing.Size(120, 30);
 			this.btnGuideAndExport.Text = "导入和备份";
 			this.btnGuideAndExport.ButtonClick += new System.EventHandler(this.btnGuideAndExport_ButtonClick);
 			// 
@@ -496,7 +492,7 @@ namespace FileSend.Forms
 			this.btnDelete.ImageScaling = System.Windows.Forms.ToolStripItemImageScaling.None;
 			this.btnDelete.ImageTransparentColor = System.Drawing.Color.Magenta;
 			this.btnDelete.Name = "btnDelete";
-			this.btnDelete.Size = new System.Drawing.Size(ChatPageSize, ChatPageSize);
+			this.btnDelete.Size = new System.Drawing.Size(30, 30);
 			this.btnDelete.Text = "删除";
 			this.btnDelete.Click += new System.EventHandler(this.btnDelete_Click);
 			// 
@@ -508,7 +504,7 @@ namespace FileSend.Forms
 			this.btnRefrush.ImageScaling = System.Windows.Forms.ToolStripItemImageScaling.None;
 			this.btnRefrush.ImageTransparentColor = System.Drawing.Color.Magenta;
 			this.btnRefrush.Name = "btnRefrush";
-			this.btnRefrush.Size = new System.Drawing.Size(ChatPageSize, ChatPageSize);
+			this.btnRefrush.Size = new System.Drawing.Size(30, 30);
 			this.btnRefrush.Text = "刷新";
 			this.btnRefrush.Click += new System.EventHandler(this.btnRefrush_Click);
 			// 
@@ -667,8 +663,7 @@ namespace FileSend.Forms
 					}
 				}
 								
-				string cmdTextSelect = "SELECT * FROM Users";
-				faForm.cmdChatHistory.CommandText = cmdTextSelect;
+				faForm.cmdChatHistory.CommandText = "SELECT * FROM Users";
 				OleDbDataAdapter adapter = new OleDbDataAdapter(faForm.cmdChatHistory);
 				DataSet ds = new DataSet();
 				adapter.Fill(ds);
@@ -713,11 +708,11 @@ namespace FileSend.Forms
 			// The image key is the UID. Users without a small icon get the "NoHead" key set in the
 			// designer.
 			Image tmpImage = faForm.ilSmallUserIcon.Images[UID];
-			String imageIndex = UID;
+			String imageKey = UID;
 			
 			if(tmpImage == null)
 			{
-				imageIndex = "NoHead";
+				imageKey = "NoHead";
 			}
 			else
 			{
@@ -726,7 +721,7 @@ namespace FileSend.Forms
 			TreeNode groupTN = tvUsers.Nodes[GroupName];
 			// Contact text is "UserName(UID)". Other code strips or slices that suffix by fixed
 			// lengths, so this format must not change.
-			groupTN.Nodes.Add(UID, string.Format("{0}({1})",UserName,UID), imageIndex, imageIndex);
+			groupTN.Nodes.Add(UID, string.Format("{0}({1})",UserName,UID), imageKey, imageKey);
 
 			groupTN.Text = string.Format("{0}({1})", groupTN.Name, groupTN.Nodes.Count.ToString());
 
@@ -884,7 +879,7 @@ namespace FileSend.Forms
 
 			// The year-1000 start date differs from the first row's date, so a date header is
 			// written before the first message.
-			DateTime dtPrice = new DateTime(1000, 1, 1);
+			DateTime dtPrev = new DateTime(1000, 1, 1);
 
 			for(int i = 0, rows = newTable.Rows.Count; i <= rows-1; i++)
 			{
@@ -896,12 +891,12 @@ namespace FileSend.Forms
 				long ticks = long.Parse((string)tmpRow[2]);
 				DateTime tmpDT = new DateTime(ticks);
 
-				if(tmpDT.Date != dtPrice.Date)
+				if(tmpDT.Date != dtPrev.Date)
 				{
 					InsertText(string.Empty, 0, writer);
 					InsertText(string.Format("日期:{0}", tmpDT.ToShortDateString()), 10, writer);
 					InsertText("_____________________________________________________", 0, writer);
-					dtPrice = tmpDT;
+					dtPrev = tmpDT;
 				}
 
 				// When column 1 is true, the line is labelled with the other party's name.
@@ -1151,23 +1146,23 @@ namespace FileSend.Forms
 
 					ds = new DataSet();
 					adapter.Fill(ds);
-					DataTable oldTable2 = ds.Tables[0];
+					DataTable oldHistoryTable = ds.Tables[0];
 					
-					if(oldTable2.Rows.Count == 0)
+					if(oldHistoryTable.Rows.Count == 0)
 					{
 						continue;
 					}
 
-					for(int k = 0; k <= oldTable2.Rows.Count - 1; k++)
+					for(int k = 0; k <= oldHistoryTable.Rows.Count - 1; k++)
 					{
-						DataRow row2 = oldTable2.Rows[k];
+						DataRow historyRow = oldHistoryTable.Rows[k];
 
-						bool isSendOut = (bool)row2[1];
-						long time = long.Parse((string)row2[2]);
-						string content = (string)row2[3];
-						string font = (string)row2[4];
-						int size = (int)row2[5];
-						int color = (int)row2[6];
+						bool isSendOut = (bool)historyRow[1];
+						long time = long.Parse((string)historyRow[2]);
+						string content = (string)historyRow[3];
+						string font = (string)historyRow[4];
+						int size = (int)historyRow[5];
+						int color = (int)historyRow[6];
 
 						// WriteToHistory returns false for rows it does not store. So importCount
 						// can be below recordCount.

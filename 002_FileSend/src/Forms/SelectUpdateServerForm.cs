@@ -124,15 +124,15 @@ namespace FileSend.Forms
                 }
             }
 
-            string SpecifyCopyManifestFile = lvServers.SelectedItems[0].SubItems[2].Text;
+            string newVersion = lvServers.SelectedItems[0].SubItems[2].Text;
             try
             {
-                Version SpecifyVersion = new Version(SpecifyCopyManifestFile);
-                SpecifyCopyManifestFile = SpecifyVersion.ToString();
+                Version SpecifyVersion = new Version(newVersion);
+                newVersion = SpecifyVersion.ToString();
             }
             catch
             {
-                SpecifyCopyManifestFile = null;
+                newVersion = null;
             }
 
 
@@ -147,8 +147,8 @@ namespace FileSend.Forms
                 try
                 {
                     ListViewItem lvi = lvServers.SelectedItems[0];
-                    UserNode lastUser = (UserNode)lvi.Tag;
-                    SelfUpdateThread selfUpdateTh = new SelfUpdateThread(faForm, lastUser.MyIPEndPoint, SpecifyCopyManifestFile);
+                    UserNode selectedUser = (UserNode)lvi.Tag;
+                    SelfUpdateThread selfUpdateTh = new SelfUpdateThread(faForm, selectedUser.MyIPEndPoint, newVersion);
                     selfUpdateTh.Start();
                 }
                 catch

@@ -76,9 +76,9 @@ namespace FileSend.Forms
 				}
 				else
 				{
-					foreach (Control control2 in base.Controls)
+					foreach (Control control in base.Controls)
 					{
-						control2.Visible = true;
+						control.Visible = true;
 					}
 					base.BackgroundImage = null;
 					base.IsShowTopic = true;
