@@ -73,20 +73,20 @@ namespace FileSend.MyControls
         {
             base.OnSizeChanged(e);
             //宽度不大于0时不修改图块尺寸。
-            int Threshold = 0;
+            int scrollBarWidth = 0;
 
             //根据系统版本预留滚动条的宽度。
             if ((Environment.OSVersion.Version) >= (new Version(6, 0, 0, 0)))
             {
-                Threshold = 17;
+                scrollBarWidth = 17;
             }
             else
             {
-                Threshold = 30;
+                scrollBarWidth = 30;
             }
 
             Size newSize = TileSize;
-            newSize.Width = this.Width - Threshold;
+            newSize.Width = this.Width - scrollBarWidth;
             // TileSize is only assigned when both dimensions are positive, so a control narrower
             // than the reserve keeps its previous tile size.
             if (newSize.Width > 0 && newSize.Height > 0)
@@ -185,11 +185,10 @@ namespace FileSend.MyControls
 
             Region region;
             const int curveRadius = 4;
-            Rectangle t = item.Bounds;
             {
                 // The region uses the same 4-pixel corner radius as the arcs drawn below, so fill
                 // and outline meet at the corners.
-                region = SharedFunction.CreateRoundRectRgn(t.Left, item.Bounds.Top,
+                region = SharedFunction.CreateRoundRectRgn(item.Bounds.Left, item.Bounds.Top,
                                                             item.Bounds.Right, item.Bounds.Bottom, curveRadius, curveRadius);
             }
             
@@ -254,7 +253,7 @@ namespace FileSend.MyControls
 
                         //按边框宽度偏移，高亮矩形框才能
                         //和项的边界重合。
-                        g.TranslateTransform((float)borderOffset, (float)borderOffset);
+                        g.TranslateTransform(borderOffset, borderOffset);
                         // Clipping to each item's bounds keeps the background fill, text and
                         // highlight of one item from spilling onto its neighbours.
                         foreach (ListViewItem lvi in this.Items)
@@ -280,7 +279,6 @@ namespace FileSend.MyControls
             if (this.SmallImageList != null)
             {
                 smallIconWidth = this.SmallImageList.ImageSize.Width;
-                int smallIconHeight = this.SmallImageList.ImageSize.Height;
             }
             if (this.LargeImageList != null)
             {
@@ -292,7 +290,7 @@ namespace FileSend.MyControls
             SolidBrush brush = new SolidBrush(this.BackColor);
             // Filling with the control back colour covers the natively drawn item before it is
             // redrawn here.
-            g.FillRectangle(brush, new Rectangle(newLvi.Bounds.Left, newLvi.Bounds.Top, newLvi.Bounds.Width, newLvi.Bounds.Height));
+            g.FillRectangle(brush, newLvi.Bounds);
             brush.Dispose();
 
             //绘制图标

@@ -50,7 +50,7 @@ namespace FileSend.MyControls
                 if (value <= 0)
                     return;
                 _RoundRectWidth = value;
-                RefrushMyButton();
+                RefrushMyTrackBar();
             }
         }
 
@@ -66,7 +66,7 @@ namespace FileSend.MyControls
                 if (value <= 0)
                     return;
                 _BorderWidth = value;
-                RefrushMyButton();
+                RefrushMyTrackBar();
             }
         }
 
@@ -125,7 +125,7 @@ namespace FileSend.MyControls
                 //才重画控件，并触发ValueChange事件
                 if (needRefrush)
                 {
-                    this.RefrushMyButton();
+                    this.RefrushMyTrackBar();
                     OnValueChanged(new EventArgs());
                 }
             }
@@ -136,7 +136,7 @@ namespace FileSend.MyControls
         /// <summary>
         /// 刷新控件
         /// </summary>
-        private void RefrushMyButton()
+        private void RefrushMyTrackBar()
         {
             this.Invalidate();
         }
@@ -147,7 +147,7 @@ namespace FileSend.MyControls
         protected override void OnParentBackColorChanged(EventArgs e)
         {
             base.OnParentBackColorChanged(e);
-            RefrushMyButton();
+            RefrushMyTrackBar();
         }
         /// <summary>
         /// 重载OnPaint方法
@@ -206,8 +206,8 @@ namespace FileSend.MyControls
             points[5] = new System.Drawing.Point(panRect.Left, panRect.Top);
 
             //Get The Border Color
-            int halfNum = (this.Value * 255) / Maximum;
-            System.Drawing.Color resultColor = SharedFunction.HSB2RGBColor(halfNum, 255, 50);
+            int hue = (this.Value * 255) / Maximum;
+            System.Drawing.Color resultColor = SharedFunction.HSB2RGBColor(hue, 255, 50);
             path.AddLines(points);
             System.Drawing.Pen pen = new System.Drawing.Pen(System.Drawing.Color.White);
 

@@ -104,7 +104,7 @@ namespace FileSend.Threads
         void SendFile(FileNode cFileNode, NetworkStream SendStream)
         {
             int bytesSent = 0;
-            byte[] lst = new byte[bufferSize];
+            byte[] buffer = new byte[bufferSize];
             FileStream fs = new FileStream(cFileNode.FullName, FileMode.Open, FileAccess.Read, FileShare.Read, 1024 * 1024);
             try
             {
@@ -112,9 +112,9 @@ namespace FileSend.Threads
                 {
                     do
                     {
-                        bytesSent = fs.Read(lst, 0, bufferSize);
+                        bytesSent = fs.Read(buffer, 0, bufferSize);
 
-                        SendStream.Write(lst, 0, bytesSent);
+                        SendStream.Write(buffer, 0, bytesSent);
 
                     } while (bytesSent == bufferSize);
                 }

@@ -72,8 +72,8 @@ namespace FileSend.Threads
                 CloseFile(rootFileNode, rootFileNode.FullName);
             else
             {
-                FolderNode.TraversalFileNodeDelegate OFdegt = new FolderNode.TraversalFileNodeDelegate(CloseFile);
-                rootFolderNode.TraversalFileNode(OFdegt, rootFolderNode.FullName);
+                FolderNode.TraversalFileNodeDelegate closeFileMethod = new FolderNode.TraversalFileNodeDelegate(CloseFile);
+                rootFolderNode.TraversalFileNode(closeFileMethod, rootFolderNode.FullName);
             }
         }
         private delegate void StopDelegate();
@@ -325,8 +325,8 @@ namespace FileSend.Threads
 
                     //从本地文件夹初始更新
                     faForm.ChangeListViewItemText(newLvi, "初始化中(Self)", 2);
-                    FolderNode.TraversalFileNodeDelegate OFdegt = new FolderNode.TraversalFileNodeDelegate(OpenFileNodeStream);
-                    rootFolderNode.TraversalFileNode(OFdegt, rootFolderNode.FullName);//遍历打开所有文件的流
+                    FolderNode.TraversalFileNodeDelegate openFileStreamMethod = new FolderNode.TraversalFileNodeDelegate(OpenFileNodeStream);
+                    rootFolderNode.TraversalFileNode(openFileStreamMethod, rootFolderNode.FullName);//遍历打开所有文件的流
                     List<FileNode> tmpOrderList = new List<FileNode>();
                     rootFolderNode.getFileOrder(tmpOrderList);
                     #region Item 02 比对完毕后对方开始发送
