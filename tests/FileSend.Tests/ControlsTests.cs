@@ -24,7 +24,7 @@ namespace FileSend.Tests
             }
         }
 
-        // J7: the palette opened by 更改外观 stays open while it is used, its swatch recolours every open
+        // The palette opened by 更改外观 stays open while it is used, its swatch recolours every open
         // window at once, and a click on another window of the program closes it
         [Fact]
         public void PaletteStaysOpenRecoloursEveryOpenWindowAndClosesOnAClickElsewhere()
@@ -77,7 +77,7 @@ namespace FileSend.Tests
             form.Dispose();
         }
 
-        // J6: a list in details view, scrolled sideways, draws each cell under its column, and draws a row
+        // A list in details view, scrolled sideways, draws each cell under its column, and draws a row
         // that has more cells than columns
         [Fact]
         public void DetailsViewDrawsCellsUnderTheirColumnsWhenScrolled()

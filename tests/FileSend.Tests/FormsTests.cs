@@ -85,7 +85,7 @@ namespace FileSend.Tests
             // the picture itself reaches rtbSend only on Windows: Mono's RichTextBox pastes no image
         }
 
-        // J3: a message sent while a network thread waits on the chat window to show a received one goes out
+        // A message sent while a network thread waits on the chat window to show a received one goes out
         // once that one is shown
         [Fact]
         public void SendWhileAReceivedMessageWaitsForTheWindow()

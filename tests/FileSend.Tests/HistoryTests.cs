@@ -139,7 +139,7 @@ namespace FileSend.Tests
             history.Dispose();
         }
 
-        // J5: a backup that cannot be written leaves the history open, and a backup after it is written whole
+        // A backup that cannot be written leaves the history open, and a backup after it is written whole
         [Fact]
         public void FailedBackupLeavesTheHistoryOpen()
         {

@@ -35,7 +35,7 @@ namespace FileSend.Tests
             }
         }
 
-        // J9: the peer accepts video, frames and sound travel over TCP and are shown and played; hanging up ends both,
+        // The peer accepts video, frames and sound travel over TCP and are shown and played; hanging up ends both,
         // and so does closing the chat window
         [Fact]
         public void VideoAndAudioChatReachThePeerUntilHangUp()

@@ -114,7 +114,7 @@ namespace FileSend.Tests
             lock (got) return got.Dequeue();
         }
 
-        // J1: it starts with its own settings and deletes the file named after -DEL
+        // It starts with its own settings and deletes the file named after -DEL
         [Fact]
         public void StartsWithOwnSettingsAndDeletesTheDelFile()
         {
@@ -142,7 +142,7 @@ namespace FileSend.Tests
             }
         }
 
-        // J2: a peer answering on UDP gets this side's profile, sends its own, is listed with name and
+        // A peer answering on UDP gets this side's profile, sends its own, is listed with name and
         // avatar, stays listed while it announces itself, and goes when it says offline
         [Fact]
         public void PeerIsListedWithNameAndAvatarAndLeavesOnOffline()
@@ -190,7 +190,7 @@ namespace FileSend.Tests
             Assert.False(users.Items.ContainsKey(info.UID));
         }
 
-        // J2: the heartbeat thread sends to each listed peer by its address (no broadcast needed), so a peer
+        // The heartbeat thread sends to each listed peer by its address (no broadcast needed), so a peer
         // that answers what is addressed to it stays listed, while a silent one drops out after 20 s
         [Fact]
         public void PeerAnsweringTheAddressedHeartBeatStaysListed()
@@ -231,7 +231,7 @@ namespace FileSend.Tests
             Assert.False(main.htOnlineUsersList.ContainsKey(silent.UID));
         }
 
-        // J3: an object sent to a peer's address goes on a connection of its own, closed once the peer took it
+        // An object sent to a peer's address goes on a connection of its own, closed once the peer took it
         [Fact]
         public void ObjectSentToAnAddressClosesItsConnection()
         {
@@ -245,7 +245,7 @@ namespace FileSend.Tests
             Assert.Equal(-1, ns.ReadByte());
         }
 
-        // J3: a message goes over TCP into the contact's chat window, and the typing status arrives
+        // A message goes over TCP into the contact's chat window, and the typing status arrives
         [Fact]
         public void MessageAndTypingStatusReachTheChatWindow()
         {
@@ -259,16 +259,16 @@ namespace FileSend.Tests
             DateTime before = chat.LastRevWriteStatusTime;
 
             // through the send box, whose Rtf carries the text to the message
-            Field<RichTextBox>(chat, "rtbSend").Text = "你好，J3 {\\}";
+            Field<RichTextBox>(chat, "rtbSend").Text = "你好 {\\}";
             Call(chat, "btnSend_Click", null, EventArgs.Empty);
             SharedFunction.TcpSendString(self.MyIPEndPoint, "Writing");
             RichTextBox received = Field<RichTextBox>(chat, "rtbRecive");
 
-            Assert.True(PumpUntil(() => received.Text.Contains("你好，J3 {\\}") && chat.LastRevWriteStatusTime > before, 5000));
+            Assert.True(PumpUntil(() => received.Text.Contains("你好 {\\}") && chat.LastRevWriteStatusTime > before, 5000));
             chat.Dispose();
         }
 
-        // J3/J4/J9: system lines show in the chat window, and the user's clipboard (several lines of RTF) stays as it was
+        // System lines show in the chat window, and the user's clipboard (several lines of RTF) stays as it was
         [Fact]
         public void SystemLineShowsWithMultiLineRtfOnTheClipboard()
         {
@@ -291,7 +291,7 @@ namespace FileSend.Tests
             chat.Dispose();
         }
 
-        // J4: a folder is sent, accepted into the save folder and resumed from what is already there
+        // A folder is sent, accepted into the save folder and resumed from what is already there
         [Fact]
         public void FolderIsAcceptedIntoSaveFolderAndResumed()
         {
@@ -327,7 +327,7 @@ namespace FileSend.Tests
             chat.Dispose();
         }
 
-        // J4: a sender whose connection drops mid-file: the receiver ends the row, says why, and stops updating it
+        // A sender whose connection drops mid-file: the receiver ends the row, says why, and stops updating it
         [Fact]
         public void FileWhoseSenderDropsMidWayEndsTheRow()
         {
@@ -360,7 +360,7 @@ namespace FileSend.Tests
             chat.Dispose();
         }
 
-        // J4: a file that cannot be created in the save folder (a folder holds its name): the receiver says so,
+        // A file that cannot be created in the save folder (a folder holds its name): the receiver says so,
         // and the sender is told and ends its row instead of waiting
         [Fact]
         public void FileThatCannotBeSavedEndsBothRows()
@@ -387,7 +387,7 @@ namespace FileSend.Tests
             chat.Dispose();
         }
 
-        // J4: a peer that closes before all it announced has come ends the read of an object or a file
+        // A peer that closes before all it announced has come ends the read of an object or a file
         [Fact]
         public void ReadsEndWhenThePeerClosesEarly()
         {
@@ -412,7 +412,7 @@ namespace FileSend.Tests
             }
         }
 
-        // J6: blacklist, move back to a group (becoming a friend), and the remark-name display mode
+        // Blacklist, move back to a group (becoming a friend), and the remark-name display mode
         [Fact]
         public void ContactIsBlacklistedMovedAndShownByRemarkName()
         {
@@ -438,7 +438,7 @@ namespace FileSend.Tests
             Assert.Equal("老王", item.Text);
         }
 
-        // J11: the about box opens, and the friends saved on exit come back with group and remark
+        // The about box opens, and the friends saved on exit come back with group and remark
         [Fact]
         public void AboutOpensAndSavedFriendsComeBack()
         {

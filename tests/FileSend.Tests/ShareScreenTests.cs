@@ -71,7 +71,7 @@ namespace FileSend.Tests
             viewer.UserShareScreenForm.Dispose();
         }
 
-        // J8: Escape in the viewer's window when it is not in full screen leaves it as it is
+        // Escape in the viewer's window when it is not in full screen leaves it as it is
         [Fact]
         public void EscapeOutsideFullScreenKeepsTheView()
         {

@@ -11,7 +11,7 @@ using Xunit;
 
 namespace FileSend.Tests
 {
-    // J10: updates. The updaters run as FileSend runs them: released from FileSend's resources, started with mono.
+    // Updates. The updaters run as FileSend runs them: released from FileSend's resources, started with mono.
     public class UpdateTests
     {
         static readonly Type SelfUpdateThread = typeof(MainForm).Assembly.GetType("FileSend.Threads.SelfUpdateThread");
@@ -83,7 +83,7 @@ namespace FileSend.Tests
             Assert.Equal(File.ReadAllBytes(Application.ExecutablePath), data);
         }
 
-        // U1: B's FileSendUpdate ends B, fetches A's files over TCP, and starts B again with -DEL.
+        // B's FileSendUpdate ends B, fetches A's files over TCP, and starts B again with -DEL.
         [Fact]
         public void UpdateFromPeerThroughFileSendUpdate()
         {
