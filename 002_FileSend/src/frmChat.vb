@@ -191,14 +191,14 @@ Partial Public Class frmChat
             End If
         End If
         '关闭所有正在传输的连接
-        Dim tpList As New List(Of Socket)
+        Dim socketList As New List(Of Socket)
         For Each tmpSocket As Socket In htReciveFileSockets.Values
-            tpList.Add(tmpSocket)
+            socketList.Add(tmpSocket)
         Next
         For Each tmpSocket As Socket In htSendFileSockets.Values
-            tpList.Add(tmpSocket)
+            socketList.Add(tmpSocket)
         Next
-        For Each tmpSocket As Socket In tpList
+        For Each tmpSocket As Socket In socketList
             tmpSocket.Close()
         Next
     End Sub

@@ -55,7 +55,7 @@ Public Class frmFace
             picFace.Height = picHeight - 1
 
             ' Row-major grid: with wCount 14, index 15 lands at Left 25, Top 25.
-            picFace.Left = CInt(index Mod faFaceForm.wCount) * picWidth
+            picFace.Left = (index Mod faFaceForm.wCount) * picWidth
             picFace.Top = (index \ faFaceForm.wCount) * picHeight
 
             picFace.Cursor = Cursors.Hand
@@ -75,8 +75,8 @@ Public Class frmFace
 
     Private Sub frmFace_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Columns and rows come from the size before Height is changed below.
-        wCount = CInt(Me.Width \ picWidth)
-        hCount = CInt(Me.Height \ picHeight)
+        wCount = Me.Width \ picWidth
+        hCount = Me.Height \ picHeight
 
         '计算窗口高
         Me.Height = (140 \ wCount + 1) * picHeight + 20

@@ -431,10 +431,9 @@ Public Class frmSetting
         End If
         CheckMod(sender, e)
 
-        ' 16, 17 and 18 are the Shift, Ctrl and Alt key codes (Keys.ShiftKey, ControlKey, Menu).
-        If e.KeyCode = 16 Or _
-            e.KeyCode = 17 Or _
-            e.KeyCode = 18 Then Exit Sub
+        If e.KeyCode = Keys.ShiftKey Or _
+            e.KeyCode = Keys.ControlKey Or _
+            e.KeyCode = Keys.Menu Then Exit Sub
         ' Modifier flags are summed onto MOD_NONE. For example, holding Ctrl and Alt while
         ' releasing S gives MOD_CONTROL + MOD_ALT and the text "Ctrl + Alt + S".
         If e.Control Then

@@ -68,9 +68,9 @@ Module mdlGetIconFromFile
                         ' returns the fallback. Each opened key is closed again.
                         Using typeKey As RegistryKey = key.OpenSubKey(extKey.GetValue("").ToString, False), iconKey As RegistryKey = typeKey.OpenSubKey("DefaultIcon", False)
                             Dim strDefaultIcon As String = iconKey.GetValue("").ToString
-                            Dim ligoIcon() As String = strDefaultIcon.Split(",")
-                            fileName = ligoIcon(0)
-                            iconIndex = Integer.Parse(ligoIcon(1))
+                            Dim iconParts() As String = strDefaultIcon.Split(",")
+                            fileName = iconParts(0)
+                            iconIndex = Integer.Parse(iconParts(1))
                         End Using
                     End If
                 End Using
@@ -122,9 +122,9 @@ Module mdlGetIconFromFile
 
                         Using typeKey As RegistryKey = key.OpenSubKey(extKey.GetValue("").ToString, False), iconKey As RegistryKey = typeKey.OpenSubKey("DefaultIcon", False)
                             Dim strDefaultIcon As String = iconKey.GetValue("").ToString
-                            Dim ligoIcon() As String = strDefaultIcon.Split(",")
-                            fileName = ligoIcon(0)
-                            iconIndex = Integer.Parse(ligoIcon(1))
+                            Dim iconParts() As String = strDefaultIcon.Split(",")
+                            fileName = iconParts(0)
+                            iconIndex = Integer.Parse(iconParts(1))
                         End Using
                     End If
                 End Using

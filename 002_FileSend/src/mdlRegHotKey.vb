@@ -5,12 +5,12 @@ Namespace FileSend
 ''' </summary>
 Module mdlRegHotKey
     Private Declare Function SetWindowLong Lib "user32" Alias "SetWindowLongA" _
-        (ByVal hwnd As IntPtr, ByVal nIndex As Integer, ByVal dwNewinteger As SubClassProcDelegate) As Integer
+        (ByVal hwnd As IntPtr, ByVal nIndex As Integer, ByVal dwNewLong As SubClassProcDelegate) As Integer
     Private Declare Function SetWindowLongPr Lib "user32" Alias "SetWindowLongA" _
-        (ByVal hwnd As IntPtr, ByVal nIndex As Integer, ByVal dwNewinteger As IntPtr) As Integer
+        (ByVal hwnd As IntPtr, ByVal nIndex As Integer, ByVal dwNewLong As IntPtr) As Integer
     Private Declare Function CallWindowProc Lib "user32" Alias "CallWindowProcA" _
         (ByVal lpPrevWndFunc As Integer, ByVal hwnd As IntPtr, ByVal Msg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
-    Private Declare Function RegisterHotKey Lib "user32" (ByVal hwnd As IntPtr, ByVal id As Integer, ByVal fskey_Modifiers As Integer, ByVal vk As Integer) As Integer
+    Private Declare Function RegisterHotKey Lib "user32" (ByVal hwnd As IntPtr, ByVal id As Integer, ByVal fsModifiers As Integer, ByVal vk As Integer) As Integer
     Private Declare Function UnregisterHotKey Lib "user32" (ByVal hwnd As IntPtr, ByVal id As Integer) As Integer
     Private Const WM_HOTKEY As Integer = &H312
     Private Const GWL_WNDPROC = (-4)
@@ -38,9 +38,9 @@ Module mdlRegHotKey
     ''' Modifiers combine with Or; for example, MOD_CONTROL Or MOD_ALT is &amp;H3. The result is
     ''' zero when registration fails.
     ''' </summary>
-    Public Function AddHotKey(ByVal hwnd As IntPtr, ByVal keyID As Integer, ByVal Shift As fskeyMod, ByVal KeyCode As Integer) As Integer
+    Public Function AddHotKey(ByVal hwnd As IntPtr, ByVal keyID As Integer, ByVal modifiers As fskeyMod, ByVal KeyCode As Integer) As Integer
         If Not frmMain.IsRunOnWindows Then Return 0
-        Return RegisterHotKey(hwnd, keyID, CInt(Shift), KeyCode)
+        Return RegisterHotKey(hwnd, keyID, CInt(modifiers), KeyCode)
     End Function
     Public Function DelHotKey(ByVal hwnd As IntPtr, ByVal keyID As Integer) As Integer
         If Not frmMain.IsRunOnWindows Then Return 0

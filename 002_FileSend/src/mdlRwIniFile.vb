@@ -9,10 +9,10 @@ Module mdlRwIniFile
     Friend Function ReadIni(ByVal strSectionName As String, ByVal strKeyName As String, ByVal fileName As String) As String
         ' The value is written into this buffer of 255 NULs. Longer values are cut to 254
         ' characters, and a missing key yields "" once the NULs are stripped.
-        Dim strIniDefault As String = New String(Chr(0), 255)
-        Dim strIniValue As String = ""
-        Dim intSize As Integer = GetPrivateProfileString(strSectionName, strKeyName, strIniValue, strIniDefault, 255, fileName)
-        Return strIniDefault.Replace(Chr(0), "")
+        Dim strIniValue As String = New String(Chr(0), 255)
+        Dim strIniDefault As String = ""
+        GetPrivateProfileString(strSectionName, strKeyName, strIniDefault, strIniValue, 255, fileName)
+        Return strIniValue.Replace(Chr(0), "")
     End Function
     Friend Function WriteIni(ByVal strSectionName As String, ByVal strKeyName As String, ByVal strValue As String, ByVal fileName As String) As Boolean
         Dim intResult As Integer = WritePrivateProfileString(strSectionName, strKeyName, strValue, fileName)
