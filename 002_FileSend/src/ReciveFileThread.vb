@@ -21,26 +21,26 @@ Partial Public Class ReciveFileThread
     Private StartTime As Date
     Private IsPause As Boolean = False
 
-    Public Sub New(ByVal ToRevFolder As FileSysNode.FolderNode, ByVal FileSRForm As frmChat, ByVal RevFileSocketsHashTable As Hashtable, ByVal htRunningRevSockets As Hashtable, ByVal cTcpClient As System.Net.Sockets.TcpClient, ByVal remoteVer As String)
+    Public Sub New(ByVal ToRevFolder As FileSysNode.FolderNode, ByVal chatForm As frmChat, ByVal RevFileSocketsHashTable As Hashtable, ByVal htRunningRevSockets As Hashtable, ByVal cTcpClient As System.Net.Sockets.TcpClient, ByVal remoteVer As String)
         rootNode = ToRevFolder
         RevType = FileSysNode.TransType.Folder
         threadName = rootNode.FullName
         TotalLength = rootNode.getLength()
-        initRev(FileSRForm, RevFileSocketsHashTable, htRunningRevSockets, cTcpClient, remoteVer)
+        initRev(chatForm, RevFileSocketsHashTable, htRunningRevSockets, cTcpClient, remoteVer)
 
     End Sub
 
-    Public Sub New(ByVal ToRevFile As FileSysNode.FileNode, ByVal FileSRForm As frmChat, ByVal RevFileSocketsHashTable As Hashtable, ByVal htRunningRevSockets As Hashtable, ByVal cTcpClient As System.Net.Sockets.TcpClient, ByVal remoteVer As String)
+    Public Sub New(ByVal ToRevFile As FileSysNode.FileNode, ByVal chatForm As frmChat, ByVal RevFileSocketsHashTable As Hashtable, ByVal htRunningRevSockets As Hashtable, ByVal cTcpClient As System.Net.Sockets.TcpClient, ByVal remoteVer As String)
         revFileNode = ToRevFile
         RevType = FileSysNode.TransType.File
         threadName = revFileNode.FullName
         TotalLength = revFileNode.Length
-        initRev(FileSRForm, RevFileSocketsHashTable, htRunningRevSockets, cTcpClient, remoteVer)
+        initRev(chatForm, RevFileSocketsHashTable, htRunningRevSockets, cTcpClient, remoteVer)
 
     End Sub
 
-    Private Sub initRev(ByVal FileSRForm As frmChat, ByVal RevFileSocketsHashTable As Hashtable, ByVal htRunningSockets As Hashtable, ByVal cTcpClient As System.Net.Sockets.TcpClient, ByVal remoteVer As String)
-        sForm = FileSRForm
+    Private Sub initRev(ByVal chatForm As frmChat, ByVal RevFileSocketsHashTable As Hashtable, ByVal htRunningSockets As Hashtable, ByVal cTcpClient As System.Net.Sockets.TcpClient, ByVal remoteVer As String)
+        sForm = chatForm
         basePath = sForm.cbSaveDir.Text
         htSockets = RevFileSocketsHashTable
         htActiveSockets = htRunningSockets
@@ -188,7 +188,7 @@ Partial Public Class ReciveFileThread
         Dim readLength As Integer
         EnsureUnderBasePath(newFileName)
         If Not FileSysNode.FileSystem.CreateMultiFolder(Path.GetDirectoryName(newFileName)) Then
-            RevPushResult(String.Format("创建目录失败!"), Color.Red)
+            RevPushResult("创建目录失败!", Color.Red)
             Throw New IOException("创建目录失败!")
         Else
             RevPushResult(String.Format("检查\接收文件 {0} 中 文件大小:{1}", _

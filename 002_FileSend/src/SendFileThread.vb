@@ -21,19 +21,19 @@ Partial Public Class SendFileThread
     Private StartTime As Date
 #End Region
 #Region "构造函数"
-    Public Sub New(ByVal ToSendFolder As FileSysNode.FolderNode, ByVal FileSRForm As frmChat, ByVal SendFileSocketsHashTable As Hashtable, ByVal htRunningSendSockets As Hashtable, ByVal remoteVer As Version)
+    Public Sub New(ByVal ToSendFolder As FileSysNode.FolderNode, ByVal chatForm As frmChat, ByVal SendFileSocketsHashTable As Hashtable, ByVal htRunningSendSockets As Hashtable, ByVal remoteVer As Version)
         rootNode = ToSendFolder
         sendType = FileSysNode.TransType.Folder
         threadName = rootNode.FullName
         TotalLength = rootNode.getLength
-        initThread(FileSRForm, SendFileSocketsHashTable, htRunningSendSockets, remoteVer)
+        initThread(chatForm, SendFileSocketsHashTable, htRunningSendSockets, remoteVer)
     End Sub
-    Public Sub New(ByVal ToSendFile As FileSysNode.FileNode, ByVal FileSRForm As frmChat, ByVal SendFileSocketsHashTable As Hashtable, ByVal htRunningSendSockets As Hashtable, ByVal remoteVer As Version)
+    Public Sub New(ByVal ToSendFile As FileSysNode.FileNode, ByVal chatForm As frmChat, ByVal SendFileSocketsHashTable As Hashtable, ByVal htRunningSendSockets As Hashtable, ByVal remoteVer As Version)
         sendFileNode = ToSendFile
         sendType = FileSysNode.TransType.File
         threadName = sendFileNode.FullName
         TotalLength = sendFileNode.Length
-        initThread(FileSRForm, SendFileSocketsHashTable, htRunningSendSockets, remoteVer)
+        initThread(chatForm, SendFileSocketsHashTable, htRunningSendSockets, remoteVer)
     End Sub
     Public Sub New(ByVal ToSendFile As FileSysNode.FileNode, ByVal remoteIPEndPoint As IPEndPoint, ByVal remoteVer As Version)
         sendFileNode = ToSendFile
@@ -53,8 +53,8 @@ Partial Public Class SendFileThread
     End Sub
 #End Region
 #Region "函数定义"
-    Public Sub initThread(ByVal FileSRForm As frmChat, ByVal SendFileSocketsHashTable As Hashtable, ByVal htRunningSendSockets As Hashtable, ByVal remoteVer As Version)
-        sForm = FileSRForm
+    Public Sub initThread(ByVal chatForm As frmChat, ByVal SendFileSocketsHashTable As Hashtable, ByVal htRunningSendSockets As Hashtable, ByVal remoteVer As Version)
+        sForm = chatForm
         htSockets = SendFileSocketsHashTable
         htActiveSockets = htRunningSendSockets
         If Not sForm Is Nothing Then
@@ -183,7 +183,6 @@ Partial Public Class SendFileThread
 
             If Client.Connected Then
                 Dim rStream As NetworkStream = Client.GetStream()
-                Dim TransBuffer(999) As Byte
                 frmMain.PushDebugMessage("开始发送文件/文件夹信息.")
                 Select Case Me.sendType
                     Case FileSysNode.TransType.File

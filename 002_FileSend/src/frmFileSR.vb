@@ -301,7 +301,7 @@ Public Class frmFileSR
 
     Private Sub frmFileSR_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Control.CheckForIllegalCrossThreadCalls = False
-        frmChat.SetWndRndPostion(CType(Me, Form))
+        frmChat.SetWndRndPostion(Me)
     End Sub
 
     Private Sub frmFileSR_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing

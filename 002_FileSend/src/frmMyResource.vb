@@ -235,7 +235,7 @@ Public Class frmMyResource
         Return fileItem
     End Function
 
-    Private Sub frmChat_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragEnter
+    Private Sub frmMyResource_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragEnter
         ' Only file drops are accepted.
         If e.Data.GetDataPresent(DataFormats.FileDrop) Then
             e.Effect = DragDropEffects.All
@@ -244,7 +244,7 @@ Public Class frmMyResource
         End If
     End Sub
 
-    Private Sub frmChat_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
+    Private Sub frmMyResource_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
         Dim files() As String = DirectCast(e.Data.GetData(DataFormats.FileDrop, False), String())
         Dim _thread As Threading.Thread
 

@@ -210,17 +210,17 @@ Public Class frmResources
             Exit Sub
         End Try
         Dim clientStream As Net.Sockets.NetworkStream = client.GetStream()
-        Dim returnCmd As String = String.Empty
+        Dim requestCmd As String = String.Empty
         Select Case resType
             Case "文件"
-                returnCmd = "GetFile"
+                requestCmd = "GetFile"
             Case "目录"
-                returnCmd = "GetFolder"
+                requestCmd = "GetFolder"
         End Select
 
         ' The command goes first and the name second. Each request uses its own connection, which
         ' is closed without reading a reply.
-        FileSysNode.FileSystem.TcpSendObject(returnCmd, clientStream)        '发送下载命令
+        FileSysNode.FileSystem.TcpSendObject(requestCmd, clientStream)        '发送下载命令
         FileSysNode.FileSystem.TcpSendObject(fileName, clientStream)      '发送文件下载名
         client.Close()
 

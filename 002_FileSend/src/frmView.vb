@@ -185,11 +185,11 @@ Public Class frmView
 
         If ctn Is Nothing = False Then
             Dim sDir As String
-            Dim newIam As String
+            Dim resType As String
             If ctn.ImageKey = "Folder" Then
-                newIam = "目录"
+                resType = "目录"
             Else
-                newIam = "文件"
+                resType = "文件"
             End If
 
             '如果选择的节点是Nodes(Root Node),下载整个目录;否则获取相对目录,展开后下载
@@ -206,7 +206,7 @@ Public Class frmView
             End If
 
             '调用frmResource的下载资源方法
-            Me.faForm.DownloadResource(Me.newIP, Me.newPort, newIam, sDir)
+            Me.faForm.DownloadResource(Me.newIP, Me.newPort, resType, sDir)
 
             '显示一个提示-一下载了几个资源
             faForm.faForm.NotifyIcon.ShowBalloonTip(1000, _

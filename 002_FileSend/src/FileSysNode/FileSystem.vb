@@ -167,14 +167,12 @@ Namespace FileSend.FileSysNode
         Public Shared Function ToObject(ByVal [out] As MemoryStream) As Object
             Dim binFT As New BinaryFormatter
             binFT.Binder = New NetObjectBinder
-            Dim oT As Object
             Try
                 [out].Position = 0
-                oT = binFT.Deserialize([out])
+                Return binFT.Deserialize([out])
             Catch ex As Exception
                 Return Nothing
             End Try
-            Return oT
         End Function
         ''' <summary>
         ''' 网络对象只还原对方会发送的类型, 其他类型按读取失败处理(ToObject 返回 Nothing)
@@ -207,12 +205,12 @@ Namespace FileSend.FileSysNode
                 Dim ByteObjDataLen() As Byte = BitConverter.GetBytes(ObjDataLen)
 
                 sendStream.Write(ByteObjDataLen, 0, ByteObjDataLen.Length)
-                Dim iRv As Long
+                Dim iRv As Integer
                 Dim ReadBuffer(bufferSize - 1) As Byte
                 Do
                     iRv = ms.Read(ReadBuffer, 0, bufferSize)
-                    sendStream.Write(ReadBuffer, 0, Convert.ToInt32(iRv))
-                Loop While iRv = 1000
+                    sendStream.Write(ReadBuffer, 0, iRv)
+                Loop While iRv = bufferSize
                 iRv = sendStream.ReadByte()
                 If iRv = 1 Then
                     frmMain.PushDebugMessage(String.Format("对象发送成功:类型:{0} 字符串:{1}", obj.GetType().ToString(), obj.ToString()))
@@ -247,12 +245,12 @@ Namespace FileSend.FileSysNode
                     If iRv = 0 Then Throw New IOException("连接已断开，对象未接收完整。")
                     ms.Write(ReadBuffer, 0, iRv)
                 Loop While ms.Length < ObjDataLen
-                revStream.WriteByte(CByte(1))
+                revStream.WriteByte(1)
                 Return ToObject(ms)
             Catch ex As Exception
                 frmMain.PushDebugMessage("读取对象失败.")
                 Try
-                    revStream.WriteByte(CByte(0))
+                    revStream.WriteByte(0)
                 Catch
                 End Try
                 Return Nothing
@@ -308,7 +306,6 @@ Namespace FileSend.FileSysNode
         ''' <returns></returns>
         ''' <remarks></remarks>
         Public Shared Function GetFileMD5(ByVal fileName As String) As String
-            Dim rtnMD5 As String = ""
             If Not My.Computer.FileSystem.FileExists(fileName) Then
                 Return String.Empty
             End If
@@ -316,8 +313,7 @@ Namespace FileSend.FileSysNode
             Dim CP As New MD5CryptoServiceProvider
             Dim buff() As Byte = CP.ComputeHash(FS)
             FS.Close()
-            rtnMD5 = BitConverter.ToString(buff).Replace("-", "")
-            Return rtnMD5
+            Return BitConverter.ToString(buff).Replace("-", "")
         End Function
         ''' <summary>
         ''' 获取文件局部MD5
@@ -327,8 +323,6 @@ Namespace FileSend.FileSysNode
         ''' <returns></returns>
         ''' <remarks></remarks>
         Public Shared Function GetFileMD5(ByVal fileName As String, ByVal length As Long) As String
-            Dim rtnMD5 As String = ""
-
             If Not My.Computer.FileSystem.FileExists(fileName) Then
                 Return String.Empty
             End If
@@ -345,8 +339,7 @@ Namespace FileSend.FileSysNode
             CP.TransformFinalBlock(ReadBuffer, 0, 0)
             Dim buff() As Byte = CP.Hash
             FS.Close()
-            rtnMD5 = BitConverter.ToString(buff).Replace("-", "")
-            Return rtnMD5
+            Return BitConverter.ToString(buff).Replace("-", "")
         End Function
         ''' <summary>
         ''' 获取某个地址返回的代码
