@@ -382,19 +382,19 @@ namespace FileSend.Threads
                 //进度条线程
                 Thread t = new Thread(new ThreadStart(DisplayProgress));
                 //检测文件系统是否为FAT32的标志
-                bool iFAT2GBFile = true;
+                bool canHoldOver4GB = true;
                 DriveInfo di = new DriveInfo(this.baseFolder.Substring(0, 1));
                 if (di.DriveFormat == "FAT32")
                 {
                     //如果为FAT32，则其下属的所有文件的尺寸都不能超过4GB，否则创建文件时会报错
-                    iFAT2GBFile = false;
+                    canHoldOver4GB = false;
                 }
 
                 if (IsFileThread)
                 {
                     #region FileNode接收逻辑
                     TotalLength = this.rootFileNode.Length; //总大小
-                    if (!iFAT2GBFile)
+                    if (!canHoldOver4GB)
                     {
                         CheckIsFileUp4GB(this.rootFileNode, this.baseFolder + this.rootFileNode.RelativeName);
                     }
@@ -454,7 +454,7 @@ namespace FileSend.Threads
                     TotalLength = this.rootFolderNode.getLength(); //总大小
                     //存储文件夹的全路径
                     string fatherSaveName = this.baseFolder;
-                    if (!iFAT2GBFile)
+                    if (!canHoldOver4GB)
                     {
                         FolderNode.TraversalFileNodeDelegate travelsalCheckIsFileUp4GBMethod = new FolderNode.TraversalFileNodeDelegate(CheckIsFileUp4GB);
                         this.rootFolderNode.TraversalFileNode(travelsalCheckIsFileUp4GBMethod, fatherSaveName);
