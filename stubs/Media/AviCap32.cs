@@ -1,5 +1,5 @@
 // Stand-in, compiled into FileSend off Windows only, for avicap32.dll (the camera) and the
-// user32 SendMessage/DestroyWindow calls that drive its capture window (002_FileSend/src/Media/AviCap32.cs).
+// user32 SendMessage/DestroyWindow calls that drive its capture window (FileSend/src/Media/AviCap32.cs).
 // There is no camera here: device 0 is a generated camera whose "capture window" answers the WM_CAP_*
 // messages VideoCapturer sends and, once capturing, hands the video-stream callback 24-bit bottom-up
 // frames (160x120 unless another size is set) of a moving picture, at the CaptureParms frame rate

@@ -1,5 +1,5 @@
 // Stand-in, compiled into FileSend off Windows only, for msvfw32.dll's DrawDib calls
-// (002_FileSend/src/Media/MsVfw32.cs): DrawDibDraw paints the 24-bit DIB with GDI+ through the
+// (FileSend/src/Media/MsVfw32.cs): DrawDibDraw paints the 24-bit DIB with GDI+ through the
 // Graphics behind the hdc that Graphics.GetHdc gave out (libgdiplus hands out the Graphics itself as hdc).
 using System;
 using System.Drawing;

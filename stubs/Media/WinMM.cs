@@ -1,5 +1,5 @@
 // Stand-in, compiled into FileSend off Windows only, for winmm.dll's waveOut/waveIn calls
-// (002_FileSend/src/Media/WinMM.cs). There is no sound card here; device -1/0 is a generated one:
+// (FileSend/src/Media/WinMM.cs). There is no sound card here; device -1/0 is a generated one:
 // - waveIn: each queued buffer is filled with a sine tone (16- or 8-bit PCM, every channel alike) and
 //   returned (WIM_DATA) after the time the format's rate takes to record it. The tone is
 //   300 + 10 * (process id % 40) Hz, so the two peers' tones can be told apart.
